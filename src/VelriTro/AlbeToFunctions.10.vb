@@ -7,6 +7,13 @@ Imports App.Resources
 Namespace VelriTro
 Partial Public Class AlbeToFunctions
     Inherits System.Web.UI.Page
+    Const urlslash As String = "/"
+    Const aspemtystring As String = ""
+    Const aspdemodtn As String = "YES"
+    Const aspxtrue As String = "YES"
+    Const dbtypeobdc As String = "ODBC"
+    Const dbtypeoledb As String = "OLEDB"
+    Const dbtypesql As String = "SQLSERVER"
     ''' <summary>
     ''' Order matters: folder settings load first because the URLs built below append them, and the
     ''' edition limits are copied from MasterFunctions only after LoadPDadminMaster has run.

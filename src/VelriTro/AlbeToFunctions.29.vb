@@ -15,6 +15,9 @@ Imports App.Resources
 
 Namespace VelriTro
 Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
+    Const constyes As String = "yes"
+    Const constno As String = "no"
+    Const sTSQL As String = ""
 #Region " Shopping Flow Related Code "
 
     ''' <summary>

@@ -5,6 +5,19 @@ Imports System.Security.Cryptography
 Namespace VelriTro
 Partial Public Class AlbeToFunctions
 	Inherits System.Web.UI.Page
+    Const wsmerchant As String = "discount"
+    Const wsshoppingcartid As String = "cartid"
+    Const wsgiftinfo As String = "bpmv"
+    Const wsgiftcodelogic As String = "999"
+    Const wsgiftcode1 As String = ""
+    Const wsgiftcode2 As String = ""
+    Const wsgiftcode3 As String = ""
+    Const wslitok As String = "1"
+    Const wslitnull As String = "0"
+    Const wslitblank As String = "2"
+    Const wslitnum As String = "text"
+    Const wslitinum As String = "n"
+    Const wslitmax255 As String = ""
 
     Public Sub removediscount()
         ' Discount rows are deleted only when the merchant cookie is set and the cart id is

@@ -5,6 +5,34 @@ Option Explicit On
 Namespace VelriTro
 Partial Public Class AlbeToFunctions
 	Inherits System.Web.UI.Page
+    Const nullstring As String = ""
+    Const quitfile As String = "adminlogin.aspx"
+    Const pdcPDLog As String = "adminuser"
+    Const pdcSQLReadCurrentAdminUser As String = "select * from adminusers"
+    Const pdcSQLReadAdminUserID3 As String = "select * from adminusers"
+    ReadOnly Property pdcSQLReadAdminUserID As String
+        Get
+            Return "select * from adminusers where " & App.Resources.StringTable.GetString(113322) & "='"
+        End Get
+    End Property
+    Const pdcADLevelNumregister As String = "adminlevel"
+    Const pdcFieldNameADID As String = "adminuserid"
+    Const pdcFieldNameADUserName As String = "username"
+    Const pdcChangePasswordFlag As String = "failedloginmsg"
+    Const pdcPDSuser As String = "UserCustomerId"
+    Const pdcPDAffUser As String = "affiliateid"
+    Const pdcEventFieldSep As String = Chr(31)
+    Const pdcEventRecSep As String = Chr(30)
+    Const pdcEventLogs As String = "eventlogs"
+    Const pdcFieldNameLGType As String = "eventtype"
+    Const pdcFieldNameLGCode As String = "eventcode"
+    Const pdcFieldNameLGUserid As String = "userid"
+    Const pdcFieldNameLGEventDate As String = "eventdate"
+    Const pdcFieldNameLGEventTime As String = "eventtime"
+    Const pdcFieldNameLGRecId As String = "recid"
+    Const pdcFieldNameLGEventNote As String = "eventnote"
+    Const pdcString As String = "text"
+    Const pdcInteger As String = "d"
 
     ' adminuser updated by verifyadminloggedin
 

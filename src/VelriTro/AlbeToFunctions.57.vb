@@ -1,6 +1,9 @@
 Namespace VelriTro
 Partial Public Class AlbeToFunctions
     Inherits System.Web.UI.Page
+    Const sSQLFeed7 As String = "select cat_id,name,parentid from categories where cat_id="
+    Const sSQLFeed8 As String = "parentid"
+    Const cFALSE8 As String = "y"
 
     'common declarations
 

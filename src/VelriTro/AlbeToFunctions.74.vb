@@ -232,15 +232,15 @@ Partial Public Class AlbeToFunctions
         ' write also matches the cart id.
         If adminlevel = -1 Then
             OpenDataWriter("orders|orderid=" & forderid & "|cartid=" & scartid & "|")
-            AddData("tax", 0)
-            AddData("taxcloud", dotaxcloudlookup)
-            AddData("taxmanual", 1)
+            AddData("tax", 0, "d")
+            AddData("taxcloud", dotaxcloudlookup, "d")
+            AddData("taxmanual", 1, "d")
             SaveData()
         Else
             OpenDataWriter("orders|orderid=" & forderid)
-            AddData("tax", 0)
-            AddData("taxcloud", dotaxcloudlookup)
-            AddData("taxmanual", 1)
+            AddData("tax", 0, "d")
+            AddData("taxcloud", dotaxcloudlookup, "d")
+            AddData("taxmanual", 1, "d")
             SaveData()
         End If
 

@@ -119,18 +119,18 @@ Partial Public Class AlbeToFunctions
         cloudstring.Append("}")
         cloudstring.Append(StringTable.GetString(257458))
         Dim receiveData As String = taxcloudhttppost(StringTable.GetString(257495), cloudstring.ToString)
-        Dim xmlrespdoc As New Xml.XmlDocument
+        Dim xmlrespdoc As New System.Xml.XmlDocument
         ' With no resolver, parsing fetches no external DTDs or entities named in the response.
         xmlrespdoc.XmlResolver = Nothing
         ' A reply that isn't XML throws here. The exception goes to the caller and no status is
         ' written.
         xmlrespdoc.LoadXml(receiveData)
-        Dim xnode As Xml.XmlNode
+        Dim xnode As System.Xml.XmlNode
         Dim serrormessage As String = ""
         Dim sresponsecartid As String = ""
         ' If several responseType elements come back, the last one wins. If there are none, the
         ' value stays empty.
-        Dim xnodes As Xml.XmlNodeList = xmlrespdoc.GetElementsByTagName("responseType")
+        Dim xnodes As System.Xml.XmlNodeList = xmlrespdoc.GetElementsByTagName("responseType")
         For Each xnode In xnodes
             serrormessage = checkNull(xnode.InnerText)
         Next
@@ -232,13 +232,13 @@ Partial Public Class AlbeToFunctions
         cloudstring.Append("}")
         cloudstring.Append(StringTable.GetString(257458))
         Dim receiveData As String = taxcloudhttppost(StringTable.GetString(257495), cloudstring.ToString)
-        Dim xmlrespdoc As New Xml.XmlDocument
+        Dim xmlrespdoc As New System.Xml.XmlDocument
         xmlrespdoc.XmlResolver = Nothing
         xmlrespdoc.LoadXml(receiveData)
-        Dim xnode As Xml.XmlNode
+        Dim xnode As System.Xml.XmlNode
         Dim serrormessage As String = ""
         Dim sresponsecartid As String = ""
-        Dim xnodes As Xml.XmlNodeList = xmlrespdoc.GetElementsByTagName("responseType")
+        Dim xnodes As System.Xml.XmlNodeList = xmlrespdoc.GetElementsByTagName("responseType")
         For Each xnode In xnodes
             serrormessage = checkNull(xnode.InnerText)
         Next

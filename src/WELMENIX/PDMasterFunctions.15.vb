@@ -2,7 +2,6 @@ Imports System.Web.UI
 Imports System.Web
 Imports System.Data.SqlClient
 Imports System.Math
-Imports System.String
 Imports System.IO
 Imports System.Text
 Imports System.Xml

@@ -55,7 +55,7 @@ Partial Public Class PDMasterFunctions
         cmd = "SELECT * from project"
 
         Dim fdataset As New DataSet
-        FillDataSet(fdataset, cmd)
+        FillDataSet(fdataset, cmd, "project")
 
         For i = 0 To fdataset.Tables(0).Rows.Count - 1
             For k = 0 To fdataset.Tables(0).Columns.Count - 1
@@ -74,7 +74,7 @@ Partial Public Class PDMasterFunctions
 
         cmd = "SELECT * from value"
         fdataset = New DataSet
-        FillDataSet(fdataset, cmd)
+        FillDataSet(fdataset, cmd, "value")
 
         For i = 0 To fdataset.Tables(0).Rows.Count - 1
             For k = 0 To fdataset.Tables(0).Columns.Count - 1
@@ -94,7 +94,7 @@ Partial Public Class PDMasterFunctions
             OpenDataWriter("commondata")
 
             For l = 0 To fArray1.Count - 1
-                AddData(fArray1(l), fArray2(l))
+                AddData(fArray1(l), fArray2(l), "text")
 
                 formerror = formerror & fArray1(l) & "<br>"
             Next

@@ -135,7 +135,7 @@ Partial Public Class PDMasterFunctions
         AddData("downloadstoday", 0, "f")
         AddData("downloadsmonth", 0, "f")
         AddData("ordersyesterday", 0, "f")
-        AddData("productversion", fnewkey)
+        AddData("productversion", fnewkey, "text")
 
         SaveData()
     End Sub

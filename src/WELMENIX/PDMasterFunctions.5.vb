@@ -48,12 +48,12 @@ Partial Public Class PDMasterFunctions
 			'do nothing
 		ElseIf skipnumfmt = "true" Then
 			If checkculture = "" Then checkculture = "en-US"
-			Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(checkculture)
+			Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo(checkculture)
 		Else
 			If checkculture = "" Then
 				'do nothing
 			Else
-				Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(checkculture)
+				Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo(checkculture)
 			End If
 		End If
 	End Sub

@@ -11,6 +11,14 @@ Imports System.Xml
 Namespace WELMENIX
 Partial Public Class PDMasterFunctions ' DATA analysis
     Inherits System.Web.UI.Page
+    Const cPDDBTypeODBC As String = "ODBC"
+    Const cPDDBTypeOLEDB As String = "OLEDB"
+    Const cPDDBTypeSQL As String = "SQLSERVER"
+    Const cPDDBTypeAccess As String = "msaccess"
+    Const cPDDBTypeFB As String = "firebird"
+    Const cPDTrue As String = "1"
+    Const cPDDispMsgNoAddUpdtInDemo As String = "Sorry, no changes can be saved while in demo mode."
+    Const cCFieldID As String = "pditem.pdi_id"
 
 Public Function getversion() As String
 

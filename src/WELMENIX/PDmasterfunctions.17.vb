@@ -65,7 +65,7 @@ Partial Public Class PDMasterFunctions
         Dim F3 As Object
         Dim fappendit As String
         Dim fxmldata As String = ""
-        OpenSetupDataReader(ffield)
+        OpenSetupDataReader(ffield, "")
         For Each F3 In setupxmlNodes
             Try
                 ' Records where this lookup fails are skipped. fxmldata only serves as text to

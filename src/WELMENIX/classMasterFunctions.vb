@@ -177,14 +177,14 @@ Partial Public Class PDMasterFunctions : Inherits System.Web.UI.Page
       Dim xmlfilelocation As String
       Dim xmlfileval = HttpContext.Current.Server.MapPath("Resources/dbschema.xml")
       'XML parsing
-      Dim xmlNodeList As Xml.XmlNodeList
-      Dim xmlDoc As Xml.XmlDocument
-      Dim xmlNode As Xml.XmlNode
-      Dim xmlNode2 As Xml.XmlNode
-      Dim xmlNode3 As Xml.XmlNode
+      Dim xmlNodeList As System.Xml.XmlNodeList
+      Dim xmlDoc As System.Xml.XmlDocument
+      Dim xmlNode As System.Xml.XmlNode
+      Dim xmlNode2 As System.Xml.XmlNode
+      Dim xmlNode3 As System.Xml.XmlNode
       xmlfilelocation = "Y"
       Try
-        xmlDoc = New Xml.XmlDocument()
+        xmlDoc = New System.Xml.XmlDocument()
         xmlDoc.Load(xmlfileval)
         xmlNodeList = xmlDoc.DocumentElement.ChildNodes
         For Each xmlNode In xmlNodeList
