@@ -122,12 +122,10 @@ Partial Public Class AlbeToFunctions
         ' to 1 to mark an edit. The cookie value is HTML-encoded before it goes into the
         ' attribute.
         oString.Append("<input type=""text"" onkeypress=""if (event.keyCode=='13') { return false;}"" size=""10"" style=""font-family:Arial;font-size:10px;background:#FFFFFF;color:#000000;"" name=""onr1"" value=""" & dohtmlencode(getcookie("cp2")) & """ onchange=""quickadd.onr2.value=1;"" maxlength=""30"" />")
-        oString.Append("</script>")
+        oString.Append("</form>")
         oString.Append("<script language=""javascript"">")
         oString.Append("function openalert(myURL,mywidth,myheight) { if (document.addEventListener) { window.open(myURL, ""alert123"", ""width="" + mywidth + "",height="" + myheight + "",menubar=no,status=no,resizable=no,toolbar=no,location=no"").focus(); }")
-        oString.Append("else { window.open(myURL, ""alert123"", ""width="" + mywidth + "",height="" + myheight + "",menubar=no,status=no,resizable="",toolbar=no,location=no"").focus(); }")
-        oString.Append("" & alertwinw & """ onchange=""quickadd.onr2.value=1;"" maxlength=""30"" />")
-        oString.Append("" & alertwinh & """ onchange=""quickadd.onr2.value=1;"" maxlength=""30"" />")
+        oString.Append("else { window.open(myURL, ""alert123"", ""width="" + mywidth + "",height="" + myheight + "",menubar=no,status=no,resizable=no,toolbar=no,location=no"").focus(); } }")
         oString.Append("</script>")
         rtnstring = oString.ToString()
         oString.Length = 0

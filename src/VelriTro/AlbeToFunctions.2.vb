@@ -624,7 +624,6 @@ Partial Public Class AlbeToFunctions
                 Else
                     templatefile_html = makeurlsrelative(LoadTemplateFile(StringTable.GetString(60063)))
                 End If
-                templatefile_html = makeurlsrelative(LoadTemplateFile(StringTable.GetString(60063)))
                 template_sub1_html = makeurlsrelative(LoadTemplateFile(StringTable.GetString(60088)))
                 template_sub2_html = makeurlsrelative(LoadTemplateFile(StringTable.GetString(60123)))
                 template_sub3_html = makeurlsrelative(LoadTemplateFile(StringTable.GetString(60158)))

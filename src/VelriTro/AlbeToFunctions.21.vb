@@ -161,6 +161,7 @@ Partial Public Class AlbeToFunctions
             cartoption = CInt(SaveData())
             If index = 0 Then pordItemID = cartoption
         Next
+        buywishlistitem = pordItemID
     End Function
 
 End Class

@@ -220,7 +220,7 @@ error1:
                     Dim additional As Double = 0
                     Dim showtxt As String = ""
                     Dim buyprice As String = ""
-                    OpenDataReader("select * from [cartorder] where cartid=" & vitemid)
+                    OpenDataReader("select * from [cartorder] where cartid='" & FormatSqlText(cartid) & "' and cartitemid=" & cartitemid)
 
                     If ReadDataItem.Read Then
                         taxable = ReadData("taxable")
@@ -317,7 +317,7 @@ error1:
 
         ResetOrderShipping()
         If getcookie("discountcodesarray") <> "" Then
-            codesarray = Split(getcookie("discountcodesarray"), "x")
+            codesarray = Split(getcookie("discountcodesarray"), "|")
             applydiscounts(cartid, codesarray(0))
         End If
 

@@ -8,7 +8,7 @@ Partial Public Class AlbeToFunctions
 
 
     Public Function getordertotals(ByVal stype As String, ByVal stempcustomerid As String, ByVal ztemporderid As String, ByVal stempcartid As String) As Boolean
-        If stype = "C" Then
+        If stype = "Carts" Then
             OpenDataReader("select * from PDTCART where CARTID=" & checksqlT(stempcartid) & " order by PRODUCTSORT asc")
         Else
             OpenDataReader("select * from PDTCART where TYPEID=" & checksqlN(ztemporderid))
@@ -24,7 +24,7 @@ Partial Public Class AlbeToFunctions
             Dim dQuantity, dWeight As Double
             dQuantity = ReadDataN2("QUANTITY")
             If dQuantity > 999999 Then
-                If stype = "C" Then
+                If stype = "Carts" Then
                     dQuantity = 1
                     iDeleteid = ReadDataN2("CARTID")
                     formerror = "Product not available in the quantity desired.  Item was removed from your cart."
@@ -43,20 +43,20 @@ Partial Public Class AlbeToFunctions
             End If
         Loop
 
-        If stype = "C" Then
-            If getcookie("bpmy") <> "" Then
+        If stype = "Carts" Then
+            If getcookie("discountcodesarray") <> "" Then
                 Dim arrDiscounts As Array
-                arrDiscounts = Split(getcookie("bpmy"), Chr(28))
+                arrDiscounts = Split(getcookie("discountcodesarray"), "|")
                 dDiscpct = Convert.ToDecimal(arrDiscounts(2))
                 dDiscamt = Convert.ToDecimal(arrDiscounts(1))
                 sDisccode = arrDiscounts(0)
             End If
         End If
 
-        If stype = "C" Then
+        If stype = "Carts" Then
             If getcookie("bpmv") <> "" Then
                 Dim arrGift As Array
-                arrGift = Split(getcookie("bpmv"), Chr(28))
+                arrGift = Split(getcookie("bpmv"), ";")
                 dGiftamt = Convert.ToDecimal(arrGift(1))
                 sGiftcode = arrGift(0)
             End If
@@ -96,12 +96,12 @@ Partial Public Class AlbeToFunctions
         dOrdergrandtotal = Math.Round(dOrdergrandtotal, 2)
         CloseData()
 
-        If stype = "C" And minicarten = "Y" And updateminicart = "Y" Then
+        If stype = "Carts" And minicarten = "Y" And updateminicart = "Y" Then
             saveCookie("minicartitems", iItemcount, 30)
             saveCookie("minicarttotal", dOrdergrandtotal, 30)
         End If
 
-        If stype = "C" And iDeleteid > 0 Then
+        If stype = "Carts" And iDeleteid > 0 Then
             deletecartitem(iDeleteid)
         End If
 
@@ -118,7 +118,7 @@ Partial Public Class AlbeToFunctions
         End If
         sinvOK = ""
         inverrordetail = "Insufficient inventory for the following: "
-        OpenDataReader("select p.PRODUCTID, p.PRODNAME, c.QUANTITY, p.QUANTITY from PDTCART c, PDTPRODUCT p where c.SITEID = p.SITEID and c.PRODUCTID = p.PRODUCTID and c.CARTID=" & checksqlT(scartid) & " order by p.PRODUCTID")
+        OpenDataReader("select p.PRODUCTID, p.PRODNAME, c.QUANTITY as CARTQTY, p.QUANTITY, p.DISABLE from PDTCART c, PDTPRODUCT p where c.SITEID = p.SITEID and c.PRODUCTID = p.PRODUCTID and c.CARTID=" & checksqlT(scartid) & " order by p.PRODUCTID")
         Dim iProdid, iCheckinv As Integer
         Dim dInvleft, dQuantity As Double
         iProdid = 0
@@ -127,9 +127,9 @@ Partial Public Class AlbeToFunctions
             iCheckinv = ReadDataN2("PRODUCTID")
             If ReadData("DISABLE") <> "Y" Then
                 If iCheckinv = iProdid Then
-                    dInvleft += ReadDataN2("QUANTITY")
+                    dInvleft += ReadDataN2("CARTQTY")
                 Else
-                    dInvleft = ReadDataN2("QUANTITY")
+                    dInvleft = ReadDataN2("CARTQTY")
                 End If
                 dQuantity = ReadDataN2("QUANTITY")
                 If dQuantity - dInvleft < oosthresh Then
@@ -140,16 +140,16 @@ Partial Public Class AlbeToFunctions
             iProdid = iCheckinv
         Loop
         CloseData()
-        OpenDataReader("select p.PRODUCTID, p.PRODNAME, c.QUANTITY, p.QUANTITY from PDTCARTITEM c, PDTPRODUCT p where c.SITEID = p.SITEID and c.PRODUCTID = p.PRODUCTID and c.CARTID=" & checksqlT(scartid) & " and c.TYPEVALUE='-1'")
+        OpenDataReader("select p.PRODUCTID, p.PRODNAME, c.QUANTITY as CARTQTY, p.QUANTITY, p.DISABLE from PDTCARTITEM c, PDTPRODUCT p where c.SITEID = p.SITEID and c.PRODUCTID = p.PRODUCTID and c.CARTID=" & checksqlT(scartid) & " and c.TYPEVALUE='-1'")
         iProdid = 0
         dInvleft = 0
         Do While ReadDataItem.Read
             iCheckinv = ReadDataN2("PRODUCTID")
             If ReadData("DISABLE") <> "Y" Then
                 If iCheckinv = iProdid Then
-                    dInvleft += ReadDataN2("QUANTITY")
+                    dInvleft += ReadDataN2("CARTQTY")
                 Else
-                    dInvleft = ReadDataN2("QUANTITY")
+                    dInvleft = ReadDataN2("CARTQTY")
                 End If
                 dQuantity = ReadDataN2("QUANTITY")
                 If dQuantity - dInvleft < oosthresh Then

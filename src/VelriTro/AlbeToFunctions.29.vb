@@ -96,8 +96,8 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
 
         Dim ztempstr, sreturn, zcustid As String
 
-        ztempstr = getcookie("signkey")
-        zcustid = getcookie("custid")
+        ztempstr = getcookie("SignInId")
+        zcustid = getcookie("UserCustomerId")
 
         ' Both cookies must be numeric before they are put into the query. Otherwise the visitor
         ' is treated as not signed in without a database call.
@@ -123,9 +123,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
         Dim sreturn, zcustid, zorderid As String
 
         zorderid = getcookie("orderid")
-        ' The cartid cookie value is matched against orders.customerid here, as in hasOrder,
-        ' hasShipping and hasPayment.
-        zcustid = getcookie("cartid")
+        zcustid = getcookie("UserCustomerId")
 
         If IsNumeric(zorderid) And IsNumeric(zcustid) Then
             OpenDataReader(sTSQL & "SELECT * From orders Left Join customsorderdata on orders.orderid = customsorderdata.cod_orderId where orderid=" & zorderid & " AND customerid=" & zcustid & StringTable.GetString(24349))
@@ -148,7 +146,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
         Dim sreturn, zcustid, zorderid As String
 
         zorderid = getcookie("orderid")
-        zcustid = getcookie("cartid")
+        zcustid = getcookie("UserCustomerId")
 
         If IsNumeric(zorderid) And IsNumeric(zcustid) Then
             OpenDataReader(sTSQL & "SELECT * From orders Left Join customsorderdata on orders.orderid = customsorderdata.cod_orderId where orderid=" & zorderid & " AND customerid=" & zcustid & StringTable.GetString(24349))
@@ -222,7 +220,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
         Dim zorderid, zcustid As String
 
         zorderid = getcookie("orderid")
-        zcustid = getcookie("cartid")
+        zcustid = getcookie("UserCustomerId")
 
         If IsNumeric(zorderid) And IsNumeric(zcustid) Then
             OpenDataReader(StringTable.GetString(120343) & zorderid & " AND customerid=" & zcustid & StringTable.GetString(24349))
@@ -245,7 +243,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
         Dim sreturn, zcustid, zorderid As String
 
         zorderid = getcookie("orderid")
-        zcustid = getcookie("cartid")
+        zcustid = getcookie("UserCustomerId")
 
         If IsNumeric(zorderid) And IsNumeric(zcustid) Then
             OpenDataReader(sTSQL & "SELECT * From orders Left Join customsorderdata on orders.orderid = customsorderdata.cod_orderId where orderid=" & zorderid & " AND customerid=" & zcustid & StringTable.GetString(24349))
@@ -269,7 +267,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
         Dim sreturn, zcustid, zorderid As String
 
         zorderid = getcookie("orderid")
-        zcustid = getcookie("cartid")
+        zcustid = getcookie("UserCustomerId")
 
         If IsNumeric(zorderid) And IsNumeric(zcustid) Then
             OpenDataReader(StringTable.GetString(120941) & zorderid & " AND customerid=" & zcustid & StringTable.GetString(24349))

@@ -62,55 +62,34 @@ Partial Public Class AlbeToFunctions
             End If
         End If
 
-        ' A value without "~" gets a root prefix, e.g. "shop.htm" becomes "~/shop.htm".
-        If InStr(templatefile_html, "~") = 0 Then 'fix shorthand
-            templatefile_html = "~/" + templatefile_html
-        End If
-
         Dim Strb1 As New System.Text.StringBuilder
         Strb1.Append(templatefile_html)
         If InStr(templatefile_html, "<!-- #pdfullcontent start -->") = 0 Then
             Strb1.Append("<!-- #pdfullcontent start -->")
         End If
 
-        ' Any "../" anywhere in the template skips this block, so the insertion happens at most
-        ' once.
-        If InStr(templatefile_html, "../") = 0 Then
-            Dim strdots As String = "../"
-            ' Replace hits every occurrence, so a template with several of these closing tags gets
-            ' one insertion before each.
-            Strb1.Replace("</head>", strdots + "</head>")
-            Strb1.Replace("</title>", strdots + "</title>")
-            Strb1.Replace("</style>", strdots + "</style>")
-        End If
-
         If mobileon = "1" Then
             If InStr(templatefile_html, "<!-- #pagewrap start -->") = 0 Then
                 Dim pwrap As String = getWebConfigSetting("pagewrap_style")
                 Dim pwrapstyle As String
-                ' An empty pagewrap_style setting falls back to the shop virtual path.
                 If pwrap = "" Then
-                    pwrapstyle = "<div id='pagewrap' " + pdshopvpath + ">"
+                    pwrapstyle = "<div id='pagewrap'>"
                 Else
                     pwrapstyle = "<div id='pagewrap' " + pwrap + ">"
                 End If
                 Strb1.Replace("</head>", pwrapstyle + "</head>")
-                Strb1.Replace("</title>", pwrapstyle + "</title>")
-                Strb1.Replace("</style>", pwrapstyle + "</style>")
             End If
 
             If InStr(templatefile_html, "<!-- #header section -->") = 0 Then
                 Dim headstyle As String = "<div class='pdheader'>"
                 Strb1.Replace("</head>", headstyle + "</head>")
-                Strb1.Replace("</title>", headstyle + "</title>")
-                Strb1.Replace("</style>", headstyle + "</style>")
             End If
 
-            If InStr(templatefile_html, "<!-- #sband start -->") = 0 Then
+            If InStr(templatefile_html, "<!-- #sband start -->") > 0 Then
                 Strb1.Replace("<!-- #sband start -->", "<div id='pagebanners'><!-- #sband start -->")
             End If
 
-            If InStr(templatefile_html, "<!-- #footer section -->") = 0 Then
+            If InStr(templatefile_html, "<!-- #footer section -->") > 0 Then
                 Strb1.Replace("<!-- #footer section -->", "<div class='pdfooter'></div></div><!-- #footer section -->")
             End If
 
@@ -201,10 +180,7 @@ Partial Public Class AlbeToFunctions
         Strb1.Replace("*10053", pdfont)
         Strb1.Replace("*10054", mmtabalign)
         Strb1.Replace("</head>", mischead_html + "</head>")
-        Strb1.Replace("</title>", mischead_html + "</title>")
-        Strb1.Replace("</style>", mischead_html + "</style>")
         Strb1.Replace("<body>", miscbody_html + "<body>")
-        Strb1.Replace("body>", miscbody_html + "body>")
         Strb1.Replace("</form>", miscbody_html + "</form>")
 
         ' Only when the server form exists without the server head: the form tag becomes the head
@@ -213,8 +189,6 @@ Partial Public Class AlbeToFunctions
             Strb1.Replace("<form id='pdiframem' runat='server'>", "<head id='pdhead' runat='server'>")
             Dim actionstring As String = "<form id='pdiframem' runat='server'>"
             Strb1.Replace("</head>", actionstring + "</head>")
-            Strb1.Replace("</title>", actionstring + "</title>")
-            Strb1.Replace("</style>", actionstring + "</style>")
         End If
 
         ' The wrapped iframe block is removed first, so its markers go with it; the next line
@@ -239,7 +213,7 @@ Partial Public Class AlbeToFunctions
         Dim mmpos As Integer = InStr(templatefile_html, "<!-- #pdfullcontent start -->")
         Dim tlen As Integer = Len(templatefile_html)
         templateleft_html = Left(templatefile_html, mmpos - 1)
-        templateright_html = Right(templatefile_html, tlen - mmpos - 11)
+        templateright_html = Right(templatefile_html, tlen - mmpos - 28)
     End Sub ' getMasterHtml
 
 

@@ -125,7 +125,7 @@ Partial Public Class AlbeToFunctions
             ds.Tables(0).Rows(ii)("displayshort") = dohtmlencode(ds.Tables(0).Rows(ii)("displayshort"))
             ds.Tables(0).Rows(ii)("name") = dohtmlencode(ds.Tables(0).Rows(ii)("name"))
             If checkNull(ds.Tables(0).Rows(ii)("image1")) <> "" Then
-                ds.Tables(0).Rows(ii)("catlink") = "<a href=""" & caturl & """>" & "<img border=0 " & pdimagesurl & ds.Tables(0).Rows(ii)("image1") & """" & catsimghtml & " alt=""" & dohtmlencode(ds.Tables(0).Rows(ii)("displayshort")) & """></a>"
+                ds.Tables(0).Rows(ii)("catlink") = "<a href=""" & caturl & """>" & "<img border=0 src=""" & pdimagesurl & ds.Tables(0).Rows(ii)("image1") & """" & catsimghtml & " alt=""" & dohtmlencode(ds.Tables(0).Rows(ii)("displayshort")) & """></a>"
             End If
         Next ii
         Dim myDataView As Data.DataView = New Data.DataView(ds.Tables("fcats"))

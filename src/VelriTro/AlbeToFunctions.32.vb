@@ -91,8 +91,8 @@ Partial Public Class AlbeToFunctions
         Else
             sSQL = "select zorderid, cdateordered, " _
              & "copenstatus, cPONUM from tblzorders where cacctnum = '" & scustomerid _
-             & "' and cemail =" & FormatSqlText(sEmail) _
-             & " order by zorderid desc"
+             & "' and cemail ='" & FormatSqlText(sEmail) _
+             & "' order by zorderid desc"
         End If
 
         Dim corders As New DataSet

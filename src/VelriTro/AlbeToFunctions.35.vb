@@ -30,7 +30,7 @@ Partial Public Class AlbeToFunctions
                 End If
             Else
                 Dim price As Double
-                If xonsale = "0" Then
+                If xonsale <> "0" Then
                     price = xsaleprice
                 Else
                     price = xprice
@@ -94,7 +94,7 @@ Partial Public Class AlbeToFunctions
         For j = 0 To ii - 1
             Dim thiscat As String
             Dim thiscatparent As Integer
-            thiscatparent = checkNullN(pddataset.Tables(0).Rows(j).Item("CATPARENT"))
+            thiscatparent = checkNullN(pddataset.Tables(0).Rows(j).Item("catid"))
             Dim caturl As String
             caturl = getcategoryurl(thiscatparent, checkNull(pddataset.Tables(0).Rows(j).Item("name")), checkNull(pddataset.Tables(0).Rows(j).Item("catviewcatbit1")))
             Dim catlink As String
@@ -139,7 +139,7 @@ Partial Public Class AlbeToFunctions
         dc1.Expression = "catid"
         pddataset.Tables(0).Columns.Add(dc1)
 
-        Dim dc2 As New DataColumn("catparent1", Type.GetType("System.Int32"))
+        Dim dc2 As New DataColumn("catparent1pk", Type.GetType("System.Int32"))
         dc2.Expression = "catnumber"
         pddataset.Tables(1).Columns.Add(dc2)
 
@@ -162,7 +162,7 @@ Partial Public Class AlbeToFunctions
                 ' Every subcategory is scanned for each category, so the work grows with
                 ' categories times subcategories.
                 For k = 0 To kk - 1
-                    If pddataset.Tables(1).Rows(k).Item("catparent1") = pddataset.Tables(0).Rows(j).Item("catidpk") Then
+                    If pddataset.Tables(1).Rows(k).Item("catparent1pk") = pddataset.Tables(0).Rows(j).Item("catidpk") Then
                         Dim catparent1 As Integer
                         catparent1 = checkNullN(pddataset.Tables(1).Rows(k).Item("catid"))
                         Dim caturl1 As String
@@ -196,9 +196,9 @@ Partial Public Class AlbeToFunctions
         End If
         If getWebConfigSetting("databasetype") = "SQLExpress" Then
             If reviewapp = "1" Then
-                OpenDataReader("SELECT AVG(REVIEWRATING) from PDREVIEWS WHERE ITEMID=")
+                OpenDataReader("SELECT AVG(REVIEWRATING) as average from PDREVIEWS WHERE ITEMID=" & FormatSqlText(fitemid))
             Else
-                OpenDataReader("SELECT AVG(REVIEWRATING) from PDREVIEWS WHERE ISAPPROVED=1 AND ITEMID=")
+                OpenDataReader("SELECT AVG(REVIEWRATING) as average from PDREVIEWS WHERE ISAPPROVED=1 AND ITEMID=" & FormatSqlText(fitemid))
             End If
         Else
             If reviewapp = "1" Then
@@ -251,7 +251,7 @@ Partial Public Class AlbeToFunctions
         End If
         ' The rounded value becomes part of the image path, so pdimgurl needs one file per half
         ' step from 0 to 5.
-        getAvgRatingIcon = "<a class=""pdcatsub"" href=""" & _baseUrl & "" & fitemid & "<img alt=""Rating"" src=""" & pdimgurl & "" & avgrating & """>"
+        getAvgRatingIcon = "<a class=""pdcatsub"" href=""" & _baseUrl & "" & fitemid & """><img alt=""Rating"" src=""" & pdimgurl & "" & avgrating & """></a>"
     End Function
 
 

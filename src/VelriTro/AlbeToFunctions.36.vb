@@ -160,7 +160,7 @@ Partial Public Class AlbeToFunctions
         FillDataSet(ds, str, "statelist")
         Dim dr As DataRow
         dr = ds.Tables("statelist").NewRow
-        dr("DESCRIPTION") = ""
+        dr("stateDesc") = ""
         ds.Tables("statelist").Rows.Add(dr)
         Return ds.Tables("statelist").DefaultView
     End Function
@@ -328,40 +328,40 @@ Partial Public Class AlbeToFunctions
         ' Always returns exactly twelve entries.
         Dim myList As New ArrayList
 
-        Dim tmp As String = ""
+        Dim tmp As String = "01"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "02"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "03"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "04"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "05"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "06"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "07"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "08"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "09"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "10"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "11"
         myList.Add(tmp)
 
-        tmp = ""
+        tmp = "12"
         myList.Add(tmp)
 
         Return myList

@@ -93,22 +93,22 @@ If gatewayen = "2" Then
     ApiPassword = ReadData("authkey")
     CloseData()
     ' Branches are tested in order, and the first match alone sets authver.
-    if instr(processorin,"authorizenet")>0 then
+    if instr(processorin,",authorizenet-wsdl-paypal")>0 then
         processthecc="1"
         showccoption="1"
-        authver="AIM"
+        authver="Express-Checkout"
     elseif instr(processorin,",authorizenet-wsdl") > 0 AND processccmode = "yesaimfields" then
         processthecc="1"
         showccoption="1"
         authver="Classic"
+    elseif instr(processorin,"authorizenet")>0 then
+        processthecc="1"
+        showccoption="1"
+        authver="AIM"
     elseif instr(processorin,"payflowpro")>0 and pfmode = "3" then
         processthecc="1"
         showccoption="1"
         authver="PayflowPro"
-    elseif instr(processorin,",authorizenet-wsdl-paypal")>0 then
-        processthecc="1"
-        showccoption="1"
-        authver="Express-Checkout"
     else
         authver=""
     end if

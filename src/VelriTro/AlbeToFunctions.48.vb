@@ -172,7 +172,7 @@ Partial Public Class AlbeToFunctions
                     outstr = Replace(outstr, "<amt>", showcurr(ReadDataN2("ZPrice")))
                     outstr = Replace(outstr, "<from>", ReadData("ZName"))
                     ' The recipient address is the Zcustomerid value of the gift row.
-                    Sendemail(zamt, "", ozname, oztype, dd, outstr, "html", "")
+                    Sendemail(zamt, "", dd, oztype, ozname, outstr, "html", "")
                 End If
                 CloseData()
             Next
@@ -298,11 +298,10 @@ Partial Public Class AlbeToFunctions
             'Successful discount redemption
             discountmessage = geterrtext("672")
             ' The cookie is stored as code|amount|percent, for example "ABC|5|0".
-            saveCookie("discount", zdisccode & "|" & discamt & "|" & discpct, 0)
-            ' The cart id cookie goes into the SQL unquoted, so the update runs only when it is
-            ' numeric. The cookie above is set either way.
-            If IsNumeric(getcookie("scartid")) Then
-                sqlstr = "update shoppingcarts set Zdiscamt = " & discamt & ",Zdiscpct = " & discpct & ",zdisccode='" & FormatSqlText(zdisccode) & "' where scartid = " & getcookie("scartid")
+            saveCookie("discountcodesarray", zdisccode & "|" & discamt & "|" & discpct, 0)
+            ' The cookie above is set whether or not the cart id is numeric.
+            If IsNumeric(scartid) Then
+                sqlstr = "update shoppingcarts set Zdiscamt = " & discamt & ",Zdiscpct = " & discpct & ",zdisccode='" & FormatSqlText(zdisccode) & "' where scartid = '" & FormatSqlText(scartid) & "'"
                 sqlexecute(sqlstr)
             End If
             dDiscamt = discamt
@@ -312,10 +311,10 @@ Partial Public Class AlbeToFunctions
 
         'disc code not correct
         If discvalid = "0" Or discvalid = "2" Then
-            removeCookie("discount")
-            If IsNumeric(getcookie("scartid")) Then
+            removeCookie("discountcodesarray")
+            If IsNumeric(scartid) Then
                 ' The code column is cleared to a single space, not an empty string.
-                sqlstr = "update Shoppingcarts set Zdiscamt = 0, Zdiscpct = 0,zdisccode=' ' where scartid = " & getcookie("scartid")
+                sqlstr = "update Shoppingcarts set Zdiscamt = 0, Zdiscpct = 0,zdisccode=' ' where scartid = '" & FormatSqlText(scartid) & "'"
                 sqlexecute(sqlstr)
             End If
         End If

@@ -5,7 +5,7 @@ Imports System.Security.Cryptography
 Namespace VelriTro
 Partial Public Class AlbeToFunctions
 	Inherits System.Web.UI.Page
-    Const wsmerchant As String = "discount"
+    Const wsmerchant As String = "discountcodesarray"
     Const wsshoppingcartid As String = "cartid"
     Const wsgiftinfo As String = "bpmv"
     Const wsgiftcodelogic As String = "999"
@@ -41,7 +41,7 @@ Partial Public Class AlbeToFunctions
             giftvalid = wslitnull
         Else
 
-            OpenDataReader("select giftamt,giftstatus from giftcode where giftcode = " + FormatSqlText(rstempcode))
+            OpenDataReader("select giftamt,giftstatus from giftcode where giftcode = '" + FormatSqlText(rstempcode) + "'")
             If Not ReadDataItem.Read Then
                 giftvalid = wslitnull
                 giftmessage = geterrtext(wsgiftcode1)
@@ -79,7 +79,7 @@ Partial Public Class AlbeToFunctions
                 Else
                     cartids = " and (cartid is null or cartid = " + FormatSqlText(getcookie(wsshoppingcartid)) + ")"
                 End If
-                OpenDataReader("select giftamt from giftcode where giftcode = " + FormatSqlText(rstempcode) + cartids)
+                OpenDataReader("select giftamt from giftcode where giftcode = '" + FormatSqlText(rstempcode) + "'" + cartids)
                 Do While ReadDataItem.Read
                     Dim stempamt As Double = ReadDataN2("giftamt")
                     If stempamt > 0 Then GCRedeemed = GCRedeemed + stempamt
@@ -239,7 +239,7 @@ Partial Public Class AlbeToFunctions
 	''' </summary>
 	Public Function getGCBalance(fgiftcode As String) As Double
 		'gets the balance of the giftcode i.e. the initialvalue - the amount used
-		OpenDataReader("select giftamt from GiftCode where giftcode = " + FormatSqlText(fgiftcode))
+		OpenDataReader("select giftamt from GiftCode where giftcode = '" + FormatSqlText(fgiftcode) + "'")
         Dim ibalance As Double
 		If ReadDataItem.Read Then
 			ibalance = ReadDataN2("giftamt")
@@ -249,7 +249,7 @@ Partial Public Class AlbeToFunctions
 		CloseData()
 
 		Dim dused As Double
-		OpenDataReader("select giftamt from Orders where giftcode = " + FormatSqlText(fgiftcode))
+		OpenDataReader("select giftamt from Orders where giftcode = '" + FormatSqlText(fgiftcode) + "'")
 		If ReadDataItem.Read Then
 			dused = ReadDataN2("giftamt")
 		Else
@@ -271,7 +271,7 @@ Partial Public Class AlbeToFunctions
         Dim iorderid As New ArrayList
         Dim ix As Double
 
-        OpenDataReader("select o.orderid,o.ordertotal,g.giftamt from giftcode as g inner join orders as o on o.giftcode=g.giftcode where g.giftcode = " + FormatSqlText(fgiftcode))
+        OpenDataReader("select o.orderid,o.ordertotal,g.giftamt from giftcode as g inner join orders as o on o.giftcode=g.giftcode where g.giftcode = '" + FormatSqlText(fgiftcode) + "'")
         Do While ReadDataItem.Read
             igiftamt.Add(ReadDataN2("giftamt"))
             iorderid.Add(ReadDataN2("orderid"))
@@ -282,7 +282,7 @@ Partial Public Class AlbeToFunctions
         Dim rst As Double = 0
         For ix = 0 To iorderid.Count - 1
             If iorderid.Item(ix) > 0 Then
-                getOrderVariables(iordertotal.Item(ix), iorderid.Item(ix), "")
+                getOrderVariables("", iorderid.Item(ix), "")
                 If igiftamt.Item(ix) > dOrdertotal Then
                     'update giftamount
                     sqlexecute("stp_SetCartGiftcodeAmount " & CStr(dOrdertotal) & "," & iordertotal.Item(ix) & "," & iorderid.Item(ix))
@@ -290,7 +290,7 @@ Partial Public Class AlbeToFunctions
             End If
         Next
 
-        OpenDataReader("select giftamt from Orders where giftcode = " + FormatSqlText(fgiftcode))
+        OpenDataReader("select giftamt from Orders where giftcode = '" + FormatSqlText(fgiftcode) + "'")
         If ReadDataItem.Read Then
             rst = ReadDataN2("giftamt")
         End If

@@ -252,10 +252,10 @@ Partial Public Class AlbeToFunctions
         scult = checkNull(getWebConfigSetting("AlbeToCulture"))
         ' "neutral" leaves the thread culture untouched.
         If scult = "neutral" Then Exit Sub
-        ' With SkipNumberFormat "Y" a culture is always set, defaulting to en-GB. Otherwise an
+        ' With SkipNumberFormat "1" a culture is always set, defaulting to en-GB. Otherwise an
         ' empty setting keeps the current culture. This changes number and date formatting and
         ' CDbl parsing, not CurrentUICulture.
-        If SkipNumberFormat = "Y" Then
+        If SkipNumberFormat = "1" Then
             If scult = "" Then scult = "en-GB"
             Thread.CurrentThread.CurrentCulture = New CultureInfo(scult)
             Exit Sub

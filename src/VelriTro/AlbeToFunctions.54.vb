@@ -62,7 +62,7 @@ Partial Public Class AlbeToFunctions
             Dim sql1 As String
             For i = 0 To dtcat.Rows.Count - 1
                 sql1 = "select count(*) from pdorderitems where categoryid=" & checkNullN(dtcat.Rows(i)("categoryid"))
-                dtcat.Rows(i)("itemcount") = getScalar(sql1) * 17
+                dtcat.Rows(i)("itemcount") = getScalar(sql1)
             Next
         End If
 

@@ -72,7 +72,7 @@ Partial Public Class AlbeToFunctions
             ' The row values below are read from the class fields dOrdersub, dDiscounts,
             ' dCarrierrate, dOrdertaxtotal and dOrdertotal after this call, so it must come first
             ' in each pass.
-            getOrderVariables(checkNullN(tDataSet.Tables(0).Rows(ic).Item("nOrderID")), checkNullN(tDataSet.Tables(0).Rows(ic).Item("Payment")), "")
+            getOrderVariables("", checkNullN(tDataSet.Tables(0).Rows(ic).Item("nOrderID")), "")
             tDataSet.Tables(0).Rows(ic).Item("Date") = showdate(CallByName(tDataSet.Tables(0).Rows(ic).Item("Date"), StringTable.GetString(211476), CallType.Get))
             tDataSet.Tables(0).Rows(ic).Item("Subtotal") = showcurr(dOrdersub)
             ' Discounts are held positive and shown with a leading minus. Zero or negative values
@@ -258,7 +258,7 @@ Partial Public Class AlbeToFunctions
             arrmain = arrmain & tDataTable.Rows(ics).Item("sCatname") & " &gt; "
             ics = ics - 1
         Next
-        If Right(arrmain, 3) = " &gt; " Then arrmain = Left(arrmain, Len(arrmain) - 3) ' removes final arrow
+        If Right(arrmain, 6) = " &gt; " Then arrmain = Left(arrmain, Len(arrmain) - 6) ' removes final arrow
         Return Trim(arrmain)
     End Function
     ' **************************************************************************************
@@ -317,7 +317,7 @@ Partial Public Class AlbeToFunctions
             ics = ics - 1
         Next
 
-        If Right(arrmain, 3) = " &gt; " Then arrmain = Left(arrmain, Len(arrmain) - 3)
+        If Right(arrmain, 6) = " &gt; " Then arrmain = Left(arrmain, Len(arrmain) - 6)
         Return Trim(arrmain)
     End Function
 

@@ -33,8 +33,8 @@ Function getSortbyHtml() As string
 	End If
 
 
-	tout = "<select class=""select"" name=""pagesortby"">"
-	tout = tout & getsystext("Sort by") & ": "
+	tout = getsystext("Sort by") & ": "
+	tout &= "<select class=""select"" name=""pagesortby"">"
 	' The blank first option leaves no sort chosen when pagesortby matches no value.
 	tout &= "<option value="""">&nbsp;</option>"
 	
@@ -205,15 +205,15 @@ Function getpdshopvpath as string
 		npath = left(npath,tempspot)
 
 		' For "/shop/default.aspx/cat/12" the "." is at 14, so the last 25-14-5=6 characters give
-		' "cat/12".
-		Dim fvpath as String = right(tpath,len(tpath)-tempspot-5)
+		' "cat/12"; without a path after ".aspx" it is empty.
+		Dim fvpath as String = right(tpath,Math.Max(0,len(tpath)-tempspot-5))
 
 
 		if right(fvpath,1)="/" Then
 			fvpath = left(fvpath,len(fvpath)-1)
 		End if
 
-		If urlrewriteon="YES" Then
+		If urlrewriteon="Y" Then
 			shoprewriteSql = "SELECT norm_Name, nDisplay FROM vstoreurls WHERE norm_name='" & formatsqltext(lcase(fvpath)) & "' and pkey='Default'"
 		Else
 			' Only a numeric last segment becomes a product filter: "cat/12" gives
@@ -271,7 +271,7 @@ End function
         Return "The template CSS file for """ & cssname & """ Not found."
       End If
       ' The file dependency drops the entry when the template file changes.
-      System.Web.HttpContext.Current.Cache.Insert(cssname, contents, New System.Web.Caching.CacheDependency(System.Web.HttpContext.Current.Server.MapPath(templateCacheKey & cssname)))
+      System.Web.HttpContext.Current.Cache.Insert(templateCacheKey & cssname, contents, New System.Web.Caching.CacheDependency(System.Web.HttpContext.Current.Server.MapPath(templateCacheKey & cssname)))
       Return contents
     Else
       Return contents

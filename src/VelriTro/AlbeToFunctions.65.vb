@@ -69,7 +69,7 @@ Partial Public Class AlbeToFunctions
                 pdRedirect(temprefer)
             Else
                 Dim tempencryptedid As String = MasterFunctions.getSignIn_EncryptedValue(tempcustid & tempextid)
-                Me.pdRedirect("signin.aspx?Val=" & tempencryptedid & "&refer=" & temprefer)
+                Me.pdRedirect("signin.aspx?Val=" & tempencryptedid & "&UserCustomerId=" & tempcustid & "&refer=" & temprefer)
             End If
         End If
 

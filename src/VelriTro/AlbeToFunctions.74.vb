@@ -37,7 +37,7 @@ Partial Public Class AlbeToFunctions
          & "<Address2>" & dohtmlencode(faddr1) & "</Address2>" _
          & "<Address3>" & dohtmlencode(faddr2) & "</Address3>" _
          & "<Address4 />" _
-         & "<City />" _
+         & "<City>" & dohtmlencode(fcity) & "</City>" _
          & "<State>" & dohtmlencode(fstate) & "</State>" _
          & "<Zip5>" & dohtmlencode(fzip) & "</Zip5>" _
          & "<Zip4 />" _
@@ -109,13 +109,13 @@ Partial Public Class AlbeToFunctions
         If tcen = 0 Then Return 0
         If MasterFunctions.isFeatureReady("TaxCloud") = False Then Return 0
         OpenSetupDataReader("Taxcloud", "Y")
-        Dim taxtoken As String = ReadData("Developeratthespecificaccounts")
-        Dim taxapikey As String = ReadData("Apikey")
+        Dim taxtoken As String = ReadData("apiloginid")
+        Dim taxapikey As String = ReadData("apikey")
         Dim sdefaulttic As String = ReadData("LoginID")
-        Dim sfromstreet As String = ReadData("Transkey")
-        Dim sfromcity As String = ReadData("Companycode")
-        Dim sfromstate As String = ReadData("Taxableyn")
-        Dim sfromzip As String = ReadData("Taxshipyn")
+        Dim sfromstreet As String = ReadData("origaddress")
+        Dim sfromcity As String = ReadData("origcity")
+        Dim sfromstate As String = ReadData("origstate")
+        Dim sfromzip As String = ReadData("origzip")
         CloseData()
         ' The cart id, customer id and shipping fields are read only after this call for the
         ' order.
@@ -223,7 +223,7 @@ Partial Public Class AlbeToFunctions
         For Each node In nodes
             staxmessage = checkNull(node.InnerText)
         Next
-        If staxstatus = "Success" Then
+        If staxstatus <> "Success" Then
             If adminlevel <> -1 Then
                 formerror = "TaxCloud error: " & staxmessage
             End If

@@ -109,6 +109,7 @@ Partial Public Class AlbeToFunctions
             cloudstring.Append("		""quantity"": ""1""")
             cloudstring.Append("  },")
         end if
+        cloudstring.Length -= 1
         cloudstring.Append("	],")
         cloudstring.Append("	""orderID"": """ & iOrderno & """,")
         ' Local server time with no offset. Both dates get the same value.
@@ -138,7 +139,7 @@ Partial Public Class AlbeToFunctions
         For Each xnode In xnodes
             sresponsecartid = checkNull(xnode.InnerText)
         Next
-        If serrormessage = "OK" AndAlso adminlevel <> -1 Then
+        If serrormessage <> "OK" AndAlso adminlevel <> -1 Then
             formerror = "tax capture error: " & sresponsecartid
         end if
         if adminlevel = -1 then
@@ -225,6 +226,7 @@ Partial Public Class AlbeToFunctions
             cloudstring.Append("		""quantity"": ""1""")
             cloudstring.Append("  },")
         end if
+        cloudstring.Length -= 1
         cloudstring.Append("	],")
         Dim datetimenow = now.toString("yyyy-MM-dd'T'HH:mm:ss")
         cloudstring.Append("	""dateReturned"": """ & datetimenow & """,")
@@ -246,7 +248,7 @@ Partial Public Class AlbeToFunctions
         For Each xnode In xnodes
             sresponsecartid = checkNull(xnode.InnerText)
         Next
-        If serrormessage = "OK" AndAlso adminlevel <> -1 Then
+        If serrormessage <> "OK" AndAlso adminlevel <> -1 Then
             formerror = "tax capture error: " & sresponsecartid
         end if
         if adminlevel = -1 then

@@ -188,21 +188,20 @@ Partial Public Class AlbeToFunctions
         nodeList = doc.SelectNodes(StringTable.GetString(161294))
         If Not IsDBNull(nodeList) Then
             For Each elem In nodeList
-                Dim carrier As Integer = xmlcarrier.Add(StringTable.GetString(157439))
-                ' SelectSingleNode returns Nothing when the child is absent, so InnerText then
-                ' throws.
-                Dim service As Integer = xmlservice.Add(StringTable.GetString(161339) + elem.SelectSingleNode(StringTable.GetString(161352)).InnerText)
-                Dim servicename As Integer = xmlservicename.Add(elem.SelectSingleNode(StringTable.GetString(161377)).InnerText)
                 Dim passcharge As String = elem.SelectSingleNode(StringTable.GetString(161402)).InnerText
                 ' The last two characters are split from the rest with a separator between them,
                 ' e.g. "1234" becomes "12", separator, "34". A charge shorter than two characters
                 ' makes Left throw.
                 Dim charge As Double = CDbl(Left(passcharge, Len(passcharge) - 2) + StringTable.GetString(9823) + Right(passcharge, 2))
 
-                ' Carrier, service and service name are added for every node. Charge, days, time,
-                ' options and transit are added only when the charge is above zero. CInt throws on
-                ' non-numeric text.
+                ' Every list gets an entry only when the charge is above zero, so they stay
+                ' parallel. CInt throws on non-numeric text.
                 If CInt(passcharge) > 0 Then
+                    Dim carrier As Integer = xmlcarrier.Add(StringTable.GetString(157439))
+                    ' SelectSingleNode returns Nothing when the child is absent, so InnerText then
+                    ' throws.
+                    Dim service As Integer = xmlservice.Add(StringTable.GetString(161339) + elem.SelectSingleNode(StringTable.GetString(161352)).InnerText)
+                    Dim servicename As Integer = xmlservicename.Add(elem.SelectSingleNode(StringTable.GetString(161377)).InnerText)
                     Dim pricenode As Integer = xmlcharge.Add(charge)
                     Dim dayselect As Integer = xmldays.Add(elem.SelectSingleNode(StringTable.GetString(161377)).InnerText)
                     xmltime.Add("")
