@@ -1,0 +1,43 @@
+' Plain joins of the shop jobs, called in-process on the real classes.
+Public Class ShopJoinTests
+    ' The data layer set to ODBC without a connection: a reader stops at its hidden error text,
+    ' and the SQL it was given stays in rscom.
+    Private Function Odbc() As VelriTro.AlbeToFunctions
+        Dim a As New VelriTro.AlbeToFunctions()
+        a.MasterFunctions = New WELMENIX.PDMasterFunctions()
+        a.MasterFunctions.dbstringtype = "ODBC"
+        Return a
+    End Function
+
+    <Fact>
+    Public Sub CartTotalsAndStockCheckReadTheCartAndBothQuantities()
+        Dim a = Odbc()
+        TestWeb.HiddenStop(Sub() a.getordertotals("Carts", "", "", "5"))
+        Assert.Equal("select * from PDTCART where CARTID=5 order by PRODUCTSORT asc", a.rscom.CommandText)
+        a.stopoos = "Y"
+        TestWeb.HiddenStop(Sub() a.checkinventory("5"))
+        Assert.StartsWith("select p.PRODUCTID, p.PRODNAME, c.QUANTITY as CARTQTY, p.QUANTITY, p.DISABLE from PDTCART", a.rscom.CommandText)
+    End Sub
+
+    <Fact>
+    Public Sub CustomNumberFormatsForceTheShopCulture()
+        Dim a As New VelriTro.AlbeToFunctions()
+        Dim before = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+            a.SkipNumberFormat = "1"
+            a.setPDshopculture()
+            Assert.Equal("en-GB", Threading.Thread.CurrentThread.CurrentCulture.Name)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = before
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ExpiryMonthsAreTwoDigitNumbers()
+        Dim months = New VelriTro.AlbeToFunctions().getmonths()
+        Assert.Equal(12, months.Count)
+        Assert.Equal("01", months(0))
+        Assert.Equal("12", months(11))
+    End Sub
+End Class
