@@ -12,7 +12,7 @@ Public Class ShopJoinTests
     <Fact>
     Public Sub CartTotalsAndStockCheckReadTheCartAndBothQuantities()
         Dim a = Odbc()
-        TestWeb.HiddenStop(Sub() a.getordertotals("Carts", "", "", "5"))
+        TestWeb.HiddenStop(Sub() a.getOrderVariables("", "", "5"))
         Assert.Equal("select * from PDTCART where CARTID=5 order by PRODUCTSORT asc", a.rscom.CommandText)
         a.stopoos = "Y"
         TestWeb.HiddenStop(Sub() a.checkinventory("5"))

@@ -173,7 +173,7 @@ Partial Public Class AlbeToFunctions
         End If
         If checkNull(zcartid) <> "" Then
             Dim qexists As Boolean
-            qexists = getordertotals("Carts", scustomerid, zorderid, zcartid)
+            qexists = getordertotals("C", scustomerid, zorderid, zcartid)
         End If
         getOrderVariables = texits
     End Function

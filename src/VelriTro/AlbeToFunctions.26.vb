@@ -8,7 +8,7 @@ Partial Public Class AlbeToFunctions
 
 
     Public Function getordertotals(ByVal stype As String, ByVal stempcustomerid As String, ByVal ztemporderid As String, ByVal stempcartid As String) As Boolean
-        If stype = "Carts" Then
+        If stype = "C" Then
             OpenDataReader("select * from PDTCART where CARTID=" & checksqlT(stempcartid) & " order by PRODUCTSORT asc")
         Else
             OpenDataReader("select * from PDTCART where TYPEID=" & checksqlN(ztemporderid))
@@ -24,7 +24,7 @@ Partial Public Class AlbeToFunctions
             Dim dQuantity, dWeight As Double
             dQuantity = ReadDataN2("QUANTITY")
             If dQuantity > 999999 Then
-                If stype = "Carts" Then
+                If stype = "C" Then
                     dQuantity = 1
                     iDeleteid = ReadDataN2("CARTID")
                     formerror = "Product not available in the quantity desired.  Item was removed from your cart."
@@ -43,7 +43,7 @@ Partial Public Class AlbeToFunctions
             End If
         Loop
 
-        If stype = "Carts" Then
+        If stype = "C" Then
             If getcookie("discountcodesarray") <> "" Then
                 Dim arrDiscounts As Array
                 arrDiscounts = Split(getcookie("discountcodesarray"), "|")
@@ -53,7 +53,7 @@ Partial Public Class AlbeToFunctions
             End If
         End If
 
-        If stype = "Carts" Then
+        If stype = "C" Then
             If getcookie("bpmv") <> "" Then
                 Dim arrGift As Array
                 arrGift = Split(getcookie("bpmv"), ";")
@@ -96,12 +96,12 @@ Partial Public Class AlbeToFunctions
         dOrdergrandtotal = Math.Round(dOrdergrandtotal, 2)
         CloseData()
 
-        If stype = "Carts" And minicarten = "Y" And updateminicart = "Y" Then
+        If stype = "C" And minicarten = "Y" And updateminicart = "Y" Then
             saveCookie("minicartitems", iItemcount, 30)
             saveCookie("minicarttotal", dOrdergrandtotal, 30)
         End If
 
-        If stype = "Carts" And iDeleteid > 0 Then
+        If stype = "C" And iDeleteid > 0 Then
             deletecartitem(iDeleteid)
         End If
 
