@@ -44,9 +44,9 @@ Partial Public Class AlbeToFunctions
         Loop
 
         If stype = "C" Then
-            If getcookie("bpmy") <> "" Then
+            If getcookie("discountcodesarray") <> "" Then
                 Dim arrDiscounts As Array
-                arrDiscounts = Split(getcookie("bpmy"), Chr(28))
+                arrDiscounts = Split(getcookie("discountcodesarray"), "|")
                 dDiscpct = Convert.ToDecimal(arrDiscounts(2))
                 dDiscamt = Convert.ToDecimal(arrDiscounts(1))
                 sDisccode = arrDiscounts(0)
@@ -56,7 +56,7 @@ Partial Public Class AlbeToFunctions
         If stype = "C" Then
             If getcookie("bpmv") <> "" Then
                 Dim arrGift As Array
-                arrGift = Split(getcookie("bpmv"), Chr(28))
+                arrGift = Split(getcookie("bpmv"), ";")
                 dGiftamt = Convert.ToDecimal(arrGift(1))
                 sGiftcode = arrGift(0)
             End If
@@ -118,7 +118,7 @@ Partial Public Class AlbeToFunctions
         End If
         sinvOK = ""
         inverrordetail = "Insufficient inventory for the following: "
-        OpenDataReader("select p.PRODUCTID, p.PRODNAME, c.QUANTITY, p.QUANTITY from PDTCART c, PDTPRODUCT p where c.SITEID = p.SITEID and c.PRODUCTID = p.PRODUCTID and c.CARTID=" & checksqlT(scartid) & " order by p.PRODUCTID")
+        OpenDataReader("select p.PRODUCTID, p.PRODNAME, c.QUANTITY as CARTQTY, p.QUANTITY, p.DISABLE from PDTCART c, PDTPRODUCT p where c.SITEID = p.SITEID and c.PRODUCTID = p.PRODUCTID and c.CARTID=" & checksqlT(scartid) & " order by p.PRODUCTID")
         Dim iProdid, iCheckinv As Integer
         Dim dInvleft, dQuantity As Double
         iProdid = 0
@@ -127,9 +127,9 @@ Partial Public Class AlbeToFunctions
             iCheckinv = ReadDataN2("PRODUCTID")
             If ReadData("DISABLE") <> "Y" Then
                 If iCheckinv = iProdid Then
-                    dInvleft += ReadDataN2("QUANTITY")
+                    dInvleft += ReadDataN2("CARTQTY")
                 Else
-                    dInvleft = ReadDataN2("QUANTITY")
+                    dInvleft = ReadDataN2("CARTQTY")
                 End If
                 dQuantity = ReadDataN2("QUANTITY")
                 If dQuantity - dInvleft < oosthresh Then
@@ -140,16 +140,16 @@ Partial Public Class AlbeToFunctions
             iProdid = iCheckinv
         Loop
         CloseData()
-        OpenDataReader("select p.PRODUCTID, p.PRODNAME, c.QUANTITY, p.QUANTITY from PDTCARTITEM c, PDTPRODUCT p where c.SITEID = p.SITEID and c.PRODUCTID = p.PRODUCTID and c.CARTID=" & checksqlT(scartid) & " and c.TYPEVALUE='-1'")
+        OpenDataReader("select p.PRODUCTID, p.PRODNAME, c.QUANTITY as CARTQTY, p.QUANTITY, p.DISABLE from PDTCARTITEM c, PDTPRODUCT p where c.SITEID = p.SITEID and c.PRODUCTID = p.PRODUCTID and c.CARTID=" & checksqlT(scartid) & " and c.TYPEVALUE='-1'")
         iProdid = 0
         dInvleft = 0
         Do While ReadDataItem.Read
             iCheckinv = ReadDataN2("PRODUCTID")
             If ReadData("DISABLE") <> "Y" Then
                 If iCheckinv = iProdid Then
-                    dInvleft += ReadDataN2("QUANTITY")
+                    dInvleft += ReadDataN2("CARTQTY")
                 Else
-                    dInvleft = ReadDataN2("QUANTITY")
+                    dInvleft = ReadDataN2("CARTQTY")
                 End If
                 dQuantity = ReadDataN2("QUANTITY")
                 If dQuantity - dInvleft < oosthresh Then
