@@ -35,7 +35,7 @@ Partial Public Class AlbeToFunctions
         MasterFunctions.LoadPDadminMaster()
         verifyadminloggedin(pageseclevel)
 
-        Call OpenSetupDataReader("select fixnumin, curdec1, curdec2, cursep1, cursym1, cursym2, dateplaces1, dateplaces2, datesep1, datesep2, emailadmin, emailserver, emailport, emailssl, hidecc, nosave, numdec1, numdec2, numsep1, ord1, ord2, ord3, importlogcode, notifypass, pdsslurl, pdtctchet, pdtatartl, pdver, url, urlen, useoz, oosthresh, disc2en, defaultstate, defaultcountry, autostlist, urlrewriteon, compen, tcen, tcaven, tccap, savecardcodes, skipnumfmt, smtpauthen, smtpauthpass, smtpauthuser, storename FROM pdsetup;", StringTable.GetString(1529))
+        Call OpenSetupDataReader("setupxml", StringTable.GetString(1529))
 
         fixnuminsql = ReadData("fixnumin")
         curdec1 = ReadData("curdec1")

@@ -255,11 +255,11 @@ Partial Public Class AlbeToFunctions
 
     Sub OpenSetupDataWriter(ByVal stable As String, ByVal snodes As String)
         AddDatatable = stable
-        ' An empty node gives "/pddata"; "items" gives "/pddata/items".
+        ' An empty node gives "Merchants"; "items" gives "Merchants/items".
         If snodes = "" Then
-            Adddatanode = "/pddata"
+            Adddatanode = "Merchants"
         Else
-            Adddatanode = "/pddata/" + snodes
+            Adddatanode = "Merchants/" + snodes
         End If
         ' New lists discard any fields queued by an earlier writer.
         AddDatafields = New ArrayList

@@ -20,9 +20,9 @@ Partial Public Class AlbeToFunctions
     Sub OpenXmlDataWriter(ByVal stable As String, ByVal scolumn As String, ByVal snodes As String, ByVal sid As Integer)
         AddDatatable = stable & Chr(34) & scolumn & Chr(34) & sid
         If snodes = "" Then
-            Adddatanode = "//record"
+            Adddatanode = "Merchants"
         Else
-            Adddatanode = "//record" & snodes
+            Adddatanode = "Merchants/" & snodes
         End If
         AddDatafields = New ArrayList
         AddDatavalues = New ArrayList
@@ -69,15 +69,15 @@ Partial Public Class AlbeToFunctions
         Dim stringtouse As String = ""
         If mdataset.Tables(0).Rows.Count > 0 Then
             stringtouse = checkNull(mdataset.Tables(0).Rows(0).Item(scolumnv))
-            If InStr(stringtouse, "<records") = 0 Or InStr(stringtouse, "</records>") = 0 Then
-                stringtouse = "<records></records>"
+            If InStr(stringtouse, "<Merchants") = 0 Or InStr(stringtouse, "</Merchants>") = 0 Then
+                stringtouse = "<Merchants></Merchants>"
             End If
         End If
 
         Dim queryXMLDoc As New XmlDocument
         queryXMLDoc.LoadXml(stringtouse)
 
-        Dim atnodes() As String = Split(tnode, Chr(34))
+        Dim atnodes() As String = Split(tnode, "/")
         Dim atnodescount As Integer = UBound(atnodes)
 
         Dim unode As String = ""
@@ -202,8 +202,8 @@ Partial Public Class AlbeToFunctions
                     stringtouse = MasterFunctions.pdcrypt(mdataset.Tables(0).Rows(0).Item(scolumnv))
                 End If
 
-                If InStr(stringtouse, "<records") = 0 Or InStr(stringtouse, "</records>") = 0 Then
-                    stringtouse = "<records></records>"
+                If InStr(stringtouse, "<Merchants") = 0 Or InStr(stringtouse, "</Merchants>") = 0 Then
+                    stringtouse = "<Merchants></Merchants>"
                 End If
             Else
                 stringtouse = checkNull(mdataset.Tables(0).Rows(0).Item(scolumnv))
@@ -214,7 +214,7 @@ Partial Public Class AlbeToFunctions
         Dim queryXMLDoc As New XmlDocument
         queryXMLDoc.LoadXml(stringtouse)
 
-        Dim atnodes() As String = Split(tnode, Chr(34))
+        Dim atnodes() As String = Split(tnode, "/")
         Dim atnodescount As String = UBound(atnodes)
 
 
@@ -342,8 +342,8 @@ Partial Public Class AlbeToFunctions
         End If
         readingpdsetup = 1
 
-        If InStr(stringdtouse, "<records") = 0 Or InStr(stringdtouse, "</records>") = 0 Then
-            stringdtouse = "<records></records>"
+        If InStr(stringdtouse, "<Merchants") = 0 Or InStr(stringdtouse, "</Merchants>") = 0 Then
+            stringdtouse = "<Merchants></Merchants>"
         End If
 
         stringdtouse = Regex.Replace(stringdtouse, "<\?.*\?>", "")
@@ -354,9 +354,9 @@ Partial Public Class AlbeToFunctions
         Dim tnode As String
 
         If strinb = "" Then
-            tnode = "//record"
+            tnode = "//Merchants"
         Else
-            tnode = "//record" & strinb
+            tnode = "//Merchants/" & strinb
         End If
 
         setupxmlNodes = setupxmldoc.SelectNodes(tnode)

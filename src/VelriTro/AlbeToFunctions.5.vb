@@ -17,8 +17,8 @@ Partial Public Class AlbeToFunctions
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Loads one XML column from the row with this ID into setupxmldoc and selects "data" or
-    ''' "data/snode" for the ReadSetupData functions. A missing row reads as an empty string.
+    ''' Loads one XML column from the row with this ID into setupxmldoc and selects "//Merchants"
+    ''' or "//Merchants/snode" for the ReadSetupData functions. A missing row reads as an empty string.
     ''' </summary>
     Public Sub OpenXmlDataReader(ByVal stable As String, ByVal scolumn As String, ByVal snode As String, ByVal sid As Integer)
         Dim sxpath As String
@@ -32,28 +32,28 @@ Partial Public Class AlbeToFunctions
         CloseData()
         ' Stays 1 until CloseSetupData resets it to 0.
         readingpdsetup = 1
-        ' A value without both <data> and </data> becomes an empty document, so later reads return
-        ' "" or 0 instead of failing.
-        If InStr(sxmlin, "<data>") = 0 Or InStr(sxmlin, "</data>") = 0 Then
-            sxmlin = "<data></data>"
+        ' A value without both <Merchants and </Merchants> becomes an empty document, so later
+        ' reads return "" or 0 instead of failing.
+        If InStr(sxmlin, "<Merchants") = 0 Or InStr(sxmlin, "</Merchants>") = 0 Then
+            sxmlin = "<Merchants></Merchants>"
         End If
         setupxmldoc = New XmlDocument()
         ' Leaves external references in the stored XML unresolved.
         setupxmldoc.XmlResolver = Nothing
         setupxmldoc.LoadXml(sxmlin)
         If snode = "" Then
-            sxpath = "data"
+            sxpath = "//Merchants"
         Else
-            sxpath = "data/" & snode
+            sxpath = "//Merchants/" & snode
         End If
         setupxmlNodes = setupxmldoc.SelectNodes(sxpath)
     End Sub
     Public Sub ChangeSetupDataReaderNode(ByVal strinb As String)
         Dim sxpath As String
         If strinb = "" Then
-            sxpath = "data"
+            sxpath = "//Merchants"
         Else
-            sxpath = "data/" & strinb
+            sxpath = "//Merchants/" & strinb
         End If
         setupxmlNodes = setupxmldoc.SelectNodes(sxpath)
     End Sub
@@ -166,7 +166,7 @@ Partial Public Class AlbeToFunctions
         End If
         ' Only the node selection is guarded, so a bad XPath in strin returns False.
         Try
-            langxmlNodes = langxmldoc.SelectNodes("data/" & strin)
+            langxmlNodes = langxmldoc.SelectNodes("//Merchants/" & strin)
             openlangnode = True
         Catch
             openlangnode = False

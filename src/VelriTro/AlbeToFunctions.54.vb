@@ -139,8 +139,8 @@ Partial Public Class AlbeToFunctions
     Function getCurrentMinutes() As Integer
         Dim today As DateTime = DateTime.Now
         Dim ftime As Double
-        ftime = CInt(today.DayOfYear.ToString) * 1440 * (CInt(Right(today.ToString("t"), 1)) + 1)
-        ftime = ftime + (CInt(today.ToString("tt")) * 60)
+        ftime = CInt(today.DayOfYear.ToString) * 1440
+        ftime = ftime + (today.Hour * 60)
         ftime = ftime + CInt(today.Minute.ToString)
         getCurrentMinutes = ftime
     End Function
@@ -153,16 +153,16 @@ Partial Public Class AlbeToFunctions
             System.Web.HttpContext.Current.Server.ClearError()
             adminlevel = 1 : firstlogin = "yes" : Return True
         End Try
-        OpenDataReader("select adminuserid from adminusers where adminuser='master'")
+        OpenDataReader("select adminuserid from adminusers where username='master'")
         If ReadDataItem.Read Then
             'had already entered password for master
         Else
             CloseData() : adminlevel = 1 : firstlogin = "yes" : Return True
         End If
         CloseData()
-        Dim adminuserkey As String = getcookie("pdadminkey")
+        Dim adminuserkey As String = getcookie(pdcPDLog)
         If IsNumeric(adminuserkey) Then
-            OpenDataReader("select * from adminusers where adminuserid=" & FormatSqlText(adminuserkey) & " ")
+            OpenDataReader(pdcSQLReadAdminUserID & FormatSqlText(adminuserkey) & "'")
             If ReadDataItem.Read Then
                 CloseData() : adminlevel = 1 : Return True
             Else
@@ -175,7 +175,7 @@ Partial Public Class AlbeToFunctions
             formerror = "The User Name you provided were not correctly formated. The field may contain any number or letter a-z, A-Z, 0-9, and the underscore _ character only." : Return False
         Else
             errmsg = ""
-            OpenDataReader("select adminuserid from adminusers where adminuser=" & FormatSqlText(fusername) & " ")
+            OpenDataReader("select adminuserid from adminusers where username='" & FormatSqlText(fusername) & "'")
             If ReadDataItem.Read Then
                 adminuserid = ReadDataN("adminuserid") : errmsg = ""
             Else

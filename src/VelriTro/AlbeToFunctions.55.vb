@@ -98,7 +98,7 @@ Partial Public Class AlbeToFunctions
             admincookieval = Me.getcookie(pdcPDLog)
             If admincookieval = nullstring Then
                 Me.OpenDataReader(pdcSQLReadCurrentAdminUser) ' 1 user - no parameter
-                If Me.ReadDataItem Then
+                If Me.ReadDataItem.Read() Then
                     CloseData()
                     If loginredirect = "N" Then
                         Me.showError(0, "Login Error", "Administrator Login Error", "Login Required", "")
@@ -116,7 +116,7 @@ Partial Public Class AlbeToFunctions
                 Me.showError(0, "Login Error", "Administrator Login Error", "Invalid Login", "")
             Else
                 Me.OpenDataReader(pdcSQLReadAdminUserID & Me.FormatSqlText(admincookieval) & "'")
-                If Me.ReadDataItem Then
+                If Me.ReadDataItem.Read() Then
                     curadminlevel = CInt(Me.ReadDataN2(pdcADLevelNumregister))
                     adminuser = Me.ReadData(pdcFieldNameADUserName)
                     adminuserid = CInt(Me.ReadDataN(pdcFieldNameADID))
@@ -132,7 +132,7 @@ Partial Public Class AlbeToFunctions
 
                 If (pageseclevel > 0 And pageseclevel < CInt(curadminlevel)) Then
                     Me.OpenDataReader(pdcSQLReadAdminUserID3)
-                    If Not Me.ReadDataItem Then
+                    If Not Me.ReadDataItem.Read() Then
                         adminlevel = 1
                         CloseData()
                     Else

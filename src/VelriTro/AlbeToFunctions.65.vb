@@ -158,7 +158,7 @@ Partial Public Class AlbeToFunctions
     End Function
 
     Public Function getadminorderlink(ByVal thesid As String) As String
-        If urlen = "n" Then
+        If urlen = "2" Or urlen = aspemtystring Then
             Return pdurl & pdadminfolder & "/shoporder.aspx?t=" & thesid
         Else
             Return pdsslurl & pdadminfolder & "/shoporder.aspx?t=" & thesid
@@ -259,7 +259,7 @@ Partial Public Class AlbeToFunctions
             End If
         End If
 
-        If formerror = "" And strongpasswords = "y" And demomode <> "y" And IsNumeric(tempuserid) Then
+        If formerror = "" And strongpasswords = "Y" And demomode <> "y" And IsNumeric(tempuserid) Then
             If tempdemo = "" Then
                 Dim tempfailedminutes As Integer = getCurrentMinutes() + 129600
                 OpenDataWriter("select * from adminusers where adminuserid=" & tempuserid)
@@ -274,7 +274,7 @@ Partial Public Class AlbeToFunctions
             End If
         End If
 
-        If admintimeout = "y" And demomode <> "y" And IsNumeric(tempuserid) Then
+        If admintimeout = "Y" And demomode <> "y" And IsNumeric(tempuserid) Then
             If tempfailedtimeout <> "" Then
                 If getCurrentMinutes() < CInt(tempfailedtimeout) Then
                     Dim tempdiff As Integer = CInt(tempfailedtimeout) - getCurrentMinutes()
