@@ -26,6 +26,20 @@ Public Class AdminJoinTests
     End Sub
 
     <Fact>
+    Public Sub ParameterSaveWritesBracketedFieldsAndPositionalMarks()
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.MasterFunctions = New WELMENIX.PDMasterFunctions()
+        albe.OpenDataWriter("items where id=4")
+        albe.AddData("name", "a", "text") : albe.AddData("qty", "2", "Num")
+        Try : albe.SaveDataParameters() : Catch : End Try
+        Assert.Equal("update items set [name] = ?, [qty] = ? where id=4", albe.sql)
+        albe.OpenDataWriter("items")
+        albe.AddData("name", "a", "text") : albe.AddData("qty", "2", "Num")
+        Try : albe.SaveDataParameters() : Catch : End Try
+        Assert.Equal("insert into items ([name], [qty]) values (?, ?)", albe.sql)
+    End Sub
+
+    <Fact>
     Public Sub AdminOrderLinkIsPlainWhenSecureUrlsAreOff()
         Dim albe As New VelriTro.AlbeToFunctions()
         albe.pdurl = "http://a" : albe.pdsslurl = "https://a" : albe.pdadminfolder = "/admin"

@@ -12,7 +12,7 @@ Partial Public Class AlbeToFunctions
         Catch ex As Exception
             showError(1, "012", ex.Message, "", ex.StackTrace)
         End Try
-        If stask = "add" Then
+        If stask = "nodata" Then
             cmd.CommandText = "select @@IDENTITY"
             Return cmd.ExecuteScalar()
         End If
@@ -26,7 +26,7 @@ Partial Public Class AlbeToFunctions
         Catch ex As Exception
             showError(1, "016", ex.Message, "", ex.StackTrace)
         End Try
-        If stask = "add" Then
+        If stask = "nodata" Then
             cmd.CommandText = "select @@IDENTITY"
             Return cmd.ExecuteScalar()
         End If
@@ -220,24 +220,24 @@ Partial Public Class AlbeToFunctions
         If MasterFunctions.dbtype = "Access" Then
             startdelimit = "" : enddelimit = ""
         Else
-            startdelimit = "#" : enddelimit = "#"
+            startdelimit = "[" : enddelimit = "]"
         End If
         Dim i As Integer
 
         If stask = "edit" Then
             For i = 0 To upperbound
-                allfields = allfields & startdelimit & fieldnames(i) & enddelimit & " = ?" & fieldnames(i) & ", "
+                allfields = allfields & startdelimit & fieldnames(i) & enddelimit & " = ?, "
             Next
             allfields = Left(allfields, Len(allfields) - 2)
             sql = "update " & stable & " set " & allfields & rswhere
         Else
             For i = 0 To upperbound
                 allfields = allfields & startdelimit & fieldnames(i) & enddelimit & ", "
-                stringjoin = stringjoin & "@" & fieldnames(i) & ", "
+                stringjoin = stringjoin & "?, "
             Next
             allfields = Left(allfields, Len(allfields) - 2)
             stringjoin = Trim(Left(stringjoin, Len(stringjoin) - 2))
-            sql = "insert into " & AddDatatable & " (" & allfields & ") values (?" & stringjoin & ")"
+            sql = "insert into " & AddDatatable & " (" & allfields & ") values (" & stringjoin & ")"
         End If
 
         For i = 0 To upperbound

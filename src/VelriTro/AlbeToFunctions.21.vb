@@ -140,7 +140,7 @@ Partial Public Class AlbeToFunctions
         End While
         CloseData()
         For index As Integer = 0 To prodname.Count - 1
-            OpenDataWriter("SELECT * FROM cart WHERE cartID=-1")
+            OpenDataWriter("cart")
             AddData("cartOrderID", scartid, "id")
             AddData("prodid", prodname(index), "id")
             AddData("cartUnitPrice", cartPrice(index), "num")

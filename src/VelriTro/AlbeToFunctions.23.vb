@@ -160,9 +160,9 @@ Partial Public Class AlbeToFunctions
 
         If id = 0 Then
             If ztype = "cart" Then
-                OpenDataWriter("select * from [cart] where cartid=''")
+                OpenDataWriter("cart")
             Else
-                OpenDataWriter("select * from [cartorder] where cartid=''")
+                OpenDataWriter("cartorder")
             End If
 
             AddData("cartid", pcartid, "text")

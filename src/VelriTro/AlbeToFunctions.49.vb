@@ -127,10 +127,10 @@ Partial Public Class AlbeToFunctions
             ' this cart's open order (cartidstatus below 4), or to a new row with zeroed totals.
             Dim xorderid
             If IsNumeric(forderid) Then
-                OpenDataWriter("select * from orders where orderid = " + forderid + " and cartid = " + FormatSqlText(fcartid))
+                OpenDataWriter("orders where orderid = " + forderid + " and cartid = '" + FormatSqlText(fcartid) + "'")
                 AddFormData("notes3", fnotes3, getsystext(wslitmax255), wslitnum, 0, 255)
             Else
-                OpenDataReader("select orderid from orders where cartid = " + FormatSqlText(fcartid) + " and cartidstatus < 4")
+                OpenDataReader("select orderid from orders where cartid = '" + FormatSqlText(fcartid) + "' and cartidstatus < 4")
                 If ReadDataItem.Read Then
                     xorderid = ReadDataN("orderid")
                 Else
@@ -139,10 +139,10 @@ Partial Public Class AlbeToFunctions
                 CloseData()
 
                 If xorderid > 0 Then
-                    OpenDataWriter("select * from orders where orderid = " & xorderid)
+                    OpenDataWriter("orders where orderid = " & xorderid)
                     AddFormData("notes3", fnotes3, getsystext(wslitmax255), wslitnum, 0, 255)
                 Else
-                    OpenDataWriter("select * from orders where orderid = 0")
+                    OpenDataWriter("orders")
                     AddFormData("notes3", fnotes3, getsystext(wslitmax255), wslitnum, 0, 255)
                     'blank out
                     AddData("cartid", fcartid + ";", wslitnum)

@@ -155,7 +155,7 @@ Partial Public Class AlbeToFunctions
         If faffiliate & "" = "" Then
             sSQLfrom = "orders where affiliateid<>0 and orderdate between " & fixsqldate(fstartdate) & " and " & fixsqldate(fenddate)
         Else
-            sSQLfrom = "orders where affiliateid<>0 and UPPER(affiliateid)=" & FormatSqlText(faffiliate) & " and orderdate between " & fixsqldate(fstartdate) & " and " & fixsqldate(fenddate)
+            sSQLfrom = "orders where affiliateid<>0 and UPPER(affiliateid)='" & FormatSqlText(faffiliate) & "' and orderdate between " & fixsqldate(fstartdate) & " and " & fixsqldate(fenddate)
         End If
 
         Dim ds As DataSet
@@ -188,7 +188,7 @@ Partial Public Class AlbeToFunctions
             If checkNull(ds.Tables(0).Rows(im)("affiliateid")) = "" Then
                 temppercent = 0
             Else
-                OpenDataReader("select affiliateemail, affiliatepercentageamount from affiliates where UPPER(affiliateid)=" & FormatSqlText(checkNull(ds.Tables(0).Rows(im)("affiliateid"))) & "'")
+                OpenDataReader("select affiliateemail, affiliatepercentageamount from affiliates where UPPER(affiliateid)='" & FormatSqlText(checkNull(ds.Tables(0).Rows(im)("affiliateid"))) & "'")
                 If ReadDataItem.Read = True Then
                     temppercent = ReadDataN2("affiliatepercentageamount")
                     asite = ReadData("affiliateemail")
@@ -210,8 +210,8 @@ Partial Public Class AlbeToFunctions
             orderdeductions = ordersubtotal + Math.Round((ordertotal * (ordershipping * 0.01)), 2)
             tempcommamount = ordertotal - orderdeductions
             rowcommission = Math.Round((tempcommamount * (temppercent * 0.01)), 2)
-            ds.Tables(0).Rows(im)("totalearnings") = showcurr(tempcommamount)
-            ds.Tables(0).Rows(im)("totalsold") = showcurr(rowcommission)
+            ds.Tables(0).Rows(im)("totalearnings") = showcurr(rowcommission)
+            ds.Tables(0).Rows(im)("totalsold") = showcurr(tempcommamount)
             totalsold = totalsold + tempcommamount
             totalearnings = totalearnings + rowcommission
         Next

@@ -38,7 +38,7 @@ Partial Public Class AlbeToFunctions
             displaydemo = "(DEMO) "
             formerror = StringTable.GetString(211794)
         End If
-        Dim mysqlquery As String = "SELECT nOrderID, " & displaydemo & " sOrderID as 'Order #', dOrderDate as 'Date', (sOrderSurname + ', ' + sOrderFirstname) as 'Customer', (sOrderBillCountry) as 'Country', sOrderStatusID as 'Status', sPaymentAuthCode as 'Payment', dOrderSubTotalPrice, dOrderTotalPrice, nOrderDiscount, dOrderCarrierCharge FROM Orders " & fstatussql
+        Dim mysqlquery As String = "SELECT nOrderID, sOrderID as 'Order #', dOrderDate, (sOrderSurname + ', ' + sOrderFirstname) as 'Customer', (sOrderBillCountry) as 'Country', sOrderStatusID as 'Status', sPaymentAuthCode as 'Payment', dOrderSubTotalPrice, dOrderTotalPrice, nOrderDiscount, dOrderCarrierCharge FROM Orders " & fstatussql
         FillDataSet(tDataSet, mysqlquery, "FL2")
 
         Dim tCol As DataColumn
@@ -73,7 +73,7 @@ Partial Public Class AlbeToFunctions
             ' dCarrierrate, dOrdertaxtotal and dOrdertotal after this call, so it must come first
             ' in each pass.
             getOrderVariables(checkNullN(tDataSet.Tables(0).Rows(ic).Item("nOrderID")), checkNullN(tDataSet.Tables(0).Rows(ic).Item("Payment")), "")
-            tDataSet.Tables(0).Rows(ic).Item("Date") = showdate(CallByName(tDataSet.Tables(0).Rows(ic).Item("Date"), StringTable.GetString(211476), CallType.Get))
+            tDataSet.Tables(0).Rows(ic).Item("Date") = showdate(CallByName(tDataSet.Tables(0).Rows(ic).Item("dOrderDate"), StringTable.GetString(211476), CallType.Get))
             tDataSet.Tables(0).Rows(ic).Item("Subtotal") = showcurr(dOrdersub)
             ' Discounts are held positive and shown with a leading minus. Zero or negative values
             ' show without it.

@@ -40,7 +40,7 @@ Partial Public Class AlbeToFunctions
         Dim cy_ES As Integer = countries.Add("SPAIN,ES")
         countries.Add("NORWAY,NO")
         countries.Add("POLAND,PL")
-        countries.Add("TURKEY,TK")
+        countries.Add("TURKEY,TR")
         countries.Add("AUSTRALIA,AU")
 
         Dim states As New ArrayList
@@ -59,7 +59,7 @@ Partial Public Class AlbeToFunctions
         Dim st_ID As Integer = states.Add("IDAHO,ID")
         states.Add("ILLINOIS,IL")
         Dim st_IN As Integer = states.Add("INDIANA,IN")
-        Dim st_IA As Integer = states.Add("IOWA,IO")
+        Dim st_IA As Integer = states.Add("IOWA,IA")
         Dim st_KS As Integer = states.Add("KANSAS,KS")
         Dim st_KY As Integer = states.Add("KENTUCKY,KY")
         Dim st_LA As Integer = states.Add("LOUISIANA,LA")
@@ -100,14 +100,14 @@ Partial Public Class AlbeToFunctions
         Dim c As Integer
 
         ' If no row is read, c_noID stays 0, and that 0 is what gets written.
-        OpenDataReader("select count(id) from _shop_country where code='XX'")
+        OpenDataReader("select count(id) as C1 from _shop_country where code='XX'")
         Dim c_noID As Integer
         If ReadDataItem.Read Then
             c_noID = ReadDataN("C1")
         End If
         CloseData()
 
-        OpenDataReader("select count(id) from _shop_state where code='XX'")
+        OpenDataReader("select count(id) as C1 from _shop_state where code='XX'")
         Dim s_noID As Integer
         If ReadDataItem.Read Then
             s_noID = ReadDataN("C1")
@@ -163,14 +163,14 @@ Partial Public Class AlbeToFunctions
                 Dim s As String = lx(1)
                 Dim x As String = lx(0)
                 ' Single quotes are doubled so the value stays inside the SQL string literal.
-                sqlexecute("update _shop_country set noID = " & c_noID & " where shortcode = '" & Replace(x, "'", "''") & "'")
+                sqlexecute("update _shop_country set noID = " & c_noID & " where shortcode = '" & Replace(s, "'", "''") & "'")
             Next c
 
             For c = 0 To countries.Count - 1
                 Dim lx() As String = Split(countries(c), ",")
                 Dim s As String = lx(1)
                 Dim x As String = lx(0)
-                sqlexecute("update _shop_country set noID = " & s_noID & " where shortcode = '" & Replace(x, "'", "''") & "'")
+                sqlexecute("update _shop_country set noID = " & s_noID & " where shortcode = '" & Replace(s, "'", "''") & "'")
             Next c
 
             ' This runs after both loops, so any row they just set to 2 ends up as 1 along with

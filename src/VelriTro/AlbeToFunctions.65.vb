@@ -46,7 +46,7 @@ Partial Public Class AlbeToFunctions
         End If
 
         CloseData()
-        OpenDataWriter("select * from customers where customerid=" & tempcustid)
+        OpenDataWriter("customers where customerid=" & tempcustid)
         Dim tempsignIn_EncryptedValue As String = getrandseq()
         AddData(StringTable.GetString(113322), tempsignIn_EncryptedValue, StringTable.GetString(24288))
         Call SaveData()
@@ -262,7 +262,7 @@ Partial Public Class AlbeToFunctions
         If formerror = "" And strongpasswords = "Y" And demomode <> "y" And IsNumeric(tempuserid) Then
             If tempdemo = "" Then
                 Dim tempfailedminutes As Integer = getCurrentMinutes() + 129600
-                OpenDataWriter("select * from adminusers where adminuserid=" & tempuserid)
+                OpenDataWriter("adminusers where adminuserid=" & tempuserid)
                 AddData("demouser", tempfailedminutes, StringTable.GetString(24288))
                 SaveData()
             Else
@@ -284,14 +284,14 @@ Partial Public Class AlbeToFunctions
             End If
 
             If thesecnum = 1 Then
-                OpenDataWriter("select * from adminusers where adminuserid=" & tempuserid)
+                OpenDataWriter("adminusers where adminuserid=" & tempuserid)
                 AddData("failedcount", tempfailedcount, StringTable.GetString(2182))
                 SaveData()
             End If
 
             If tempfailedcount > 5 Then
                 tempfailedtimeout = getCurrentMinutes() + 30
-                OpenDataWriter("select * from adminusers where adminuserid=" & tempuserid)
+                OpenDataWriter("adminusers where adminuserid=" & tempuserid)
                 AddData("failedtimeout", tempfailedtimeout, StringTable.GetString(24288))
                 AddData("failedcount", 0, StringTable.GetString(2182))
                 SaveData()
@@ -299,7 +299,7 @@ Partial Public Class AlbeToFunctions
         End If
 
         If formerror = "" Then
-            OpenDataWriter("select * from adminusers where adminuserid=" & tempuserid)
+            OpenDataWriter("adminusers where adminuserid=" & tempuserid)
 
             If demomode = "y" Then
                 tempsessiondemo = "y"

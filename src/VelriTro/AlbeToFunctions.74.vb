@@ -231,13 +231,13 @@ Partial Public Class AlbeToFunctions
         ' Manual tax is zeroed and the TaxCloud amount is stored in its place. The admin-level
         ' write also matches the cart id.
         If adminlevel = -1 Then
-            OpenDataWriter("orders|orderid=" & forderid & "|cartid=" & scartid & "|")
+            OpenDataWriter("orders where orderid=" & forderid & " and cartid='" & FormatSqlText(scartid) & "'")
             AddData("tax", 0, "d")
             AddData("taxcloud", dotaxcloudlookup, "d")
             AddData("taxmanual", 1, "d")
             SaveData()
         Else
-            OpenDataWriter("orders|orderid=" & forderid)
+            OpenDataWriter("orders where orderid=" & forderid)
             AddData("tax", 0, "d")
             AddData("taxcloud", dotaxcloudlookup, "d")
             AddData("taxmanual", 1, "d")

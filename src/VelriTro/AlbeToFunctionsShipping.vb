@@ -535,7 +535,7 @@ Partial Public Class AlbeToFunctions
         Next
 
         If pptoken <> "" And IsNumeric(ordertoken) Then
-            OpenDataWriter("SELECT * FROM tbwebcustomerorder WHERE ordernumber=" & ordertoken)
+            OpenDataWriter("tbwebcustomerorder where ordernumber=" & ordertoken)
             AddData("sso", shipservice, StringTable.GetString(24288))
             AddData("shipweight", defaultprice, StringTable.GetString(2182))
             AddData(StringTable.GetString(30198), servicetoken, StringTable.GetString(2182))

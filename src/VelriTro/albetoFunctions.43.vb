@@ -93,7 +93,7 @@ Partial Public Class AlbeToFunctions
             End If
 
             If x >= 0 And currentproduct <> "" Then
-                OpenDataReader("Select id FROM products WHERE prodname= " & FormatSqlText(currentproduct) & "")
+                OpenDataReader("Select id FROM products WHERE prodname= '" & FormatSqlText(currentproduct) & "'")
                 If ReadDataItem.Read() Then
                     rowok = 1
                     xx = ReadDataN("id")
@@ -103,9 +103,9 @@ Partial Public Class AlbeToFunctions
                 CloseData()
             End If
             If rowok = 1 Then
-                OpenDataWriter("SELECT * FROM products WHERE id = " & FormatSqlText(currentproduct) & "")
+                OpenDataWriter("products where id = " & xx)
             ElseIf rowok = 0 Then
-                OpenDataWriter("SELECT * FROM products WHERE id = 0")
+                OpenDataWriter("products")
             End If
 
             x = Convert.ToInt32(getrequest("prodname"))
@@ -226,9 +226,9 @@ Partial Public Class AlbeToFunctions
                 ' The category link is added only for new products, and only when the chosen
                 ' category is numeric and not -1.
                 If IsNumeric(catcolx) And catcolx <> "-1" And rowok = 0 Then
-                    OpenDataWriter("SELECT * FROM categoryshops")
-                    AddData("categoryshops.catid", catcolx, "N")
-                    AddData("categoryshops.shopid", newid, "N")
+                    OpenDataWriter("categoryshops")
+                    AddData("catid", catcolx, "N")
+                    AddData("shopid", newid, "N")
                     SaveData()
                 End If
             Else
