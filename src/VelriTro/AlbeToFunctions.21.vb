@@ -143,21 +143,21 @@ Partial Public Class AlbeToFunctions
             OpenDataWriter("cart")
             AddData("cartOrderID", scartid, "id")
             AddData("prodid", prodname(index), "id")
-            AddData("cartUnitPrice", cartPrice(index), "num")
+            AddData("cartUnitPrice", cartPrice(index), "d")
             pQuantity = cartQuantity(index)
             If pQuantity = 0 Then pQuantity = 1
-            AddData("cartQuantity", pQuantity, "numadd")
-            AddData(StringTable.GetString(31373), cartdiscount(index), "num")
+            AddData("cartQuantity", pQuantity, "n")
+            AddData(StringTable.GetString(31373), cartdiscount(index), "d")
             AddData("cartOptGName", cartGNames(index), "id")
             AddData("cartOptName", cartOptions(index), "id")
             If index = 0 Then
-                AddData("cartGiftCertID", 0, "numadd")
+                AddData("cartGiftCertID", 0, "n")
             Else
-                AddData("cartGiftCertID", pordItemID, "numadd")
+                AddData("cartGiftCertID", pordItemID, "n")
             End If
             AddData("optGrpID", cartGIDs(index), "id")
             AddData("cartInvoiceText", cartInvoiceText(index), "id")
-            AddData("cartType", cartType(index), "numadd")
+            AddData("cartType", cartType(index), "n")
             cartoption = CInt(SaveData())
             If index = 0 Then pordItemID = cartoption
         Next

@@ -29,7 +29,7 @@ Partial Public Class AlbeToFunctions
             Return False
         Else
 
-            OpenSetupDataReader("select * from pdshopsetup", "getShipUPS")
+            OpenSetupDataReader("setupxml", "getShipUPS")
             Dim upsversion As Double = ReadDataN2("setupversion")
             Dim originZip As String = ReadData(StringTable.GetString(155721))
             Dim originCountry As String = ReadData(StringTable.GetString(155742))
@@ -51,7 +51,7 @@ Partial Public Class AlbeToFunctions
             ' keep this open/read/close order.
             CloseData()
 
-            OpenSetupDataReader("select * from pdshopstore", StringTable.GetString(32455))
+            OpenSetupDataReader(StringTable.GetString(21905), StringTable.GetString(32455))
             Dim accessUser As String = ReadData(StringTable.GetString(32203))
             Dim accessLicense As String = ReadData(StringTable.GetString(32235))
             Dim accessPassword As String = ReadData(StringTable.GetString(32220))

@@ -43,14 +43,14 @@ End Using
 End Sub
 
 Public Sub getgatewayoptions()
-OpenSetupDataReader("paypal-site","paymentfacilityon")
+OpenSetupDataReader("setupxml","paymentfacilityon")
 gatewayen=ReadData("onoff")
 dim optionstring as String = ReadData("etselection")
 Dim ccvoptions As String = ReadData("ccvoptions")
 Dim processorin, ppapiversion As String
 Dim pbmoption As String = ReadData("processthecc")
 CloseData()
-OpenSetupDataReader("paypal-site","paymentprocessor")
+OpenSetupDataReader("setupxml","paymentprocessor")
 processorin=ReadData("paymentprocessor")
 ppipnen=ReadData("ppipnen")
 ppmerchantid=ReadData("ppmerchantid")
@@ -80,7 +80,7 @@ If InStr(processorin, "authorizenet") > 0 Then
         processorin = processorin & "," & "authorizenet-wsdl-paypal"
     End If
 End If
-OpenSetupDataWriter("paypal-site","paymentprocessor")
+OpenSetupDataWriter("setupxml","paymentprocessor")
 AddData("paymentprocessor",processorin,"")
 AddData("ppapiversion","","")
 Dim SaveOK As String = SaveData()
@@ -88,7 +88,7 @@ End If
 
 ' Only "2" enables gateway processing. Otherwise the show flags stay as they were.
 If gatewayen = "2" Then
-    OpenSetupDataReader("creditcardauth","authorizenet")
+    OpenSetupDataReader("setupxml","authorizenet")
     _apiUser = ReadData("authloginid")
     ApiPassword = ReadData("authkey")
     CloseData()

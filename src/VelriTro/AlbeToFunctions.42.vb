@@ -186,7 +186,7 @@ Partial Public Class AlbeToFunctions
 
         ' The setup reader is opened once for the whole table and closed after the loop, not once
         ' per row.
-        OpenSetupDataReader("services.xml", "//selection")
+        OpenSetupDataReader("setupxml", "selection")
 
         For blab = 0 To servicearr.Count - 1
             Dim arr1 As System.Array
@@ -200,7 +200,7 @@ Partial Public Class AlbeToFunctions
             objRow = objdatatab.NewRow()
             ' The node is moved before any ReadData call for this row. Reordering these lines
             ' would fill the row from the previous service's setup.
-            ChangeSetupDataReaderNode("//selection[@name='" & LCase(sname) & "," & serv)
+            ChangeSetupDataReaderNode("selection[@name='" & LCase(sname) & "," & serv & "']")
 
             objRow("servicecode") = serv
             objRow("servicename") = serN

@@ -155,7 +155,7 @@ Partial Public Class AlbeToFunctions
                 realstr = ngift.Item(zcount)
                 ' The template is read again for each recipient because the placeholders in outstr
                 ' were replaced for the previous gift.
-                OpenSetupDataReader("select * from gcdetails", "setup")
+                OpenSetupDataReader("setupxml", "setup")
                 ozname = ReadData("GCEmailSUBJECT")
                 oztype = ReadData("GCSubject")
                 dd = ReadData("GCFROMADDRESS")

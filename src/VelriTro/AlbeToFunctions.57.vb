@@ -30,7 +30,7 @@ Partial Public Class AlbeToFunctions
                         Me.AddData(ds.Tables(0).Columns(i).ColumnName, ds.Tables(0).Rows(m).Item(ds.Tables(0).Columns(i).ColumnName), "Char")
                     Else
                         If IsNumeric(ds.Tables(0).Rows(m).Item(ds.Tables(0).Columns(i).ColumnName)) = True Then
-                            Me.AddData(ds.Tables(0).Columns(i).ColumnName, ds.Tables(0).Rows(m).Item(ds.Tables(0).Columns(i).ColumnName), "Num")
+                            Me.AddData(ds.Tables(0).Columns(i).ColumnName, ds.Tables(0).Rows(m).Item(ds.Tables(0).Columns(i).ColumnName), "d")
                         End If
                     End If
                 End If

@@ -133,8 +133,8 @@ Partial Public Class AlbeToFunctions
 
                 AddData("shortcode", s, "str")
                 AddData("name", x, "str")
-                AddData("sort", 0, "dbl")
-                AddData("noID", c_noID, "dbl")
+                AddData("sort", 0, "n")
+                AddData("noID", c_noID, "n")
 
                 Dim a As String = SaveData()
             Next c
@@ -148,8 +148,8 @@ Partial Public Class AlbeToFunctions
 
                 AddData("shortcode", s, "str")
                 AddData("name", x, "str")
-                AddData("sort", 0, "dbl")
-                AddData("noID", s_noID, "dbl")
+                AddData("sort", 0, "n")
+                AddData("noID", s_noID, "n")
 
                 Dim a As String = SaveData()
             Next c

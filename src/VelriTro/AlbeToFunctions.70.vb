@@ -16,13 +16,13 @@ Function getPayFlowToken() As String
 	Dim stestenv As String = ""
 	getPayFlowToken = ""
 	'get setup info 
-	OpenSetupDataReader("PDCSetup","Core")
+	OpenSetupDataReader("setupxml","Core")
 	Dim sPayPalEmail As Object = ReadData("PayPalEmail")
 	Dim dOrderSubtotal As Object = ReadData("Ordersubtotal")
 	Dim dOrderTax As Object = ReadData("Ordertax")
 	Dim vteststore As Object = ReadData("testmode")
 	CloseData()
-	OpenSetupDataReader("PayFlow","PPC")
+	OpenSetupDataReader("setupxml","PPC")
 	Dim sPPCAABUserid As Object = ReadData("PPCAABUserid")
 	CloseData()
 	' testenv stays empty when testmode is neither of the two checked values.
@@ -92,13 +92,13 @@ Function doPayFlowPayment() As String
 		 Exit Function
 	End If
 	'get setup info 
-	OpenSetupDataReader("PDCSetup","Core")
+	OpenSetupDataReader("setupxml","Core")
 	Dim sPayPalEmail As Object = ReadData("PayPalEmail")
 	Dim dOrderTax As Object = ReadData("Ordertax")
 	Dim vteststore As Object = ReadData("testmode")
 	Dim dOrderSubtotal As Object = ReadData("Ordersubtotal")
 	CloseData()
-	OpenSetupDataReader("PayFlow","PPC")
+	OpenSetupDataReader("setupxml","PPC")
 	Dim sPPCAABUserid As Object = ReadData("PPCAABUserid")
 	CloseData()
 	If vteststore = "TRUE" Then

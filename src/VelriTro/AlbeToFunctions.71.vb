@@ -178,6 +178,7 @@ Partial Public Class AlbeToFunctions
                 ' With no row, sxml is empty and LoadXml throws an XmlException.
                 sxml = ""
             End If
+            CloseData()
             Dim dom As XmlDocument
             dom = New XmlDocument()
             ' With no resolver, LoadXml does not fetch external DTDs or entities.
@@ -218,6 +219,7 @@ Partial Public Class AlbeToFunctions
         Else
             sxml = ""
         End If
+        CloseData()
         ' This substitution is applied to the raw text before parsing, so it affects what LoadXml
         ' sees.
         sxml = Regex.Replace(sxml, StringTable.GetString(22082), StringTable.GetString(20465))

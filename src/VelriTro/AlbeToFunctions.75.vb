@@ -144,11 +144,11 @@ Partial Public Class AlbeToFunctions
         if adminlevel = -1 then
             ' Status 3 is written whatever responseType the service returned.
             OpenDataWriter("porder where pkey = " & forderid)
-                AddData("status", 3, "integer")
+                AddData("status", 3, "n")
             dim b17 as String = SaveData()
         else
             OpenDataWriter("porder where pkey = " & forderid)
-                AddData("status", 3, "integer")
+                AddData("status", 3, "n")
             dim b11 as String = SaveData()
         end if
         dotaxcloudauth = 0
@@ -252,13 +252,13 @@ Partial Public Class AlbeToFunctions
         if adminlevel = -1 then
             OpenDataWriter("porder where pkey = " & forderid)
                 ' The tax total and status are cleared whatever responseType the service returned.
-                AddData("taxtotal", 0, "integer")
-                AddData("status", 4, "integer")
+                AddData("taxtotal", 0, "n")
+                AddData("status", 4, "n")
             dim b17 as String = SaveData()
         else
             OpenDataWriter("porder where pkey = " & forderid)
-                AddData("taxtotal", 0, "integer")
-                AddData("status", 4, "integer")
+                AddData("taxtotal", 0, "n")
+                AddData("status", 4, "n")
             dim b11 as String = SaveData()
         end if
         dotaxcloudreturn = 0

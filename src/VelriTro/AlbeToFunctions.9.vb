@@ -29,7 +29,7 @@ Partial Public Class AlbeToFunctions
 
         ' All old values are read and the reader closed before any writer opens on the same setup
         ' data.
-        OpenSetupDataReader("data.xml", "setup")
+        OpenSetupDataReader("setupxml", "setup")
         pgbackimg = ReadData("pgbackimg")
         pgbackrep = ReadData("pgbackrep")
         pgbackpos = ReadData("pgbackpos")
@@ -51,7 +51,7 @@ Partial Public Class AlbeToFunctions
 
         'start writing the new file
 
-        OpenSetupDataWriter("data.xml", "setupcss")
+        OpenSetupDataWriter("setupxml", "setupcss")
 
         ' With no background image, only the one entry is written and the repeat and position
         ' values are dropped.
@@ -69,57 +69,57 @@ Partial Public Class AlbeToFunctions
         ' Each colour gets its own record only when it is non-empty, so an empty colour leaves no
         ' record at all.
         If NOT bordsecbot = "" Then
-            OpenSetupDataWriter("data.xml", "setupsecbot")
+            OpenSetupDataWriter("setupxml", "setupsecbot")
             AddData("color", bordsecbot, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
 
         If NOT bordsectop = "" Then
-            OpenSetupDataWriter("data.xml", "setupsectop")
+            OpenSetupDataWriter("setupxml", "setupsectop")
             AddData("color", bordsectop, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
 
         If NOT bordbanner1 = "" Then
-            OpenSetupDataWriter("data.xml", "setupbnr1")
+            OpenSetupDataWriter("setupxml", "setupbnr1")
             AddData("color", bordbanner1, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
         If NOT bordbanner2 = "" Then
-            OpenSetupDataWriter("data.xml", "setupbnr2")
+            OpenSetupDataWriter("setupxml", "setupbnr2")
             AddData("color", bordbanner2, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
         If NOT bordbanner3 = "" Then
-            OpenSetupDataWriter("data.xml", "setupbnr3")
+            OpenSetupDataWriter("setupxml", "setupbnr3")
             AddData("color", bordbanner3, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
         If NOT bordbanner4 = "" Then
-            OpenSetupDataWriter("data.xml", "setupbnr4")
+            OpenSetupDataWriter("setupxml", "setupbnr4")
             AddData("color", bordbanner4, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
         If NOT bordbanner5 = "" Then
-            OpenSetupDataWriter("data.xml", "setupbnr5")
+            OpenSetupDataWriter("setupxml", "setupbnr5")
             AddData("color", bordbanner5, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
 
         If NOT hdbordcolor = "" Then
-            OpenSetupDataWriter("data.xml", "setuphdcolor")
+            OpenSetupDataWriter("setupxml", "setuphdcolor")
             AddData("color", hdbordcolor, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
         If NOT hdsecbord = "" Then
-            OpenSetupDataWriter("data.xml", "setupsecbord")
+            OpenSetupDataWriter("setupxml", "setupsecbord")
             AddData("color", hdsecbord, StringTable.GetString(24288))
             tmpfile = SaveData()
         End If
 
         ' Old entries are blanked only after every new record is saved, so the values copied above
         ' are written out before the originals are cleared.
-        OpenSetupDataWriter("data.xml", "setup")
+        OpenSetupDataWriter("setupxml", "setup")
         AddData("pgbackimg", "", StringTable.GetString(24288))
         AddData("pgbackrep", "", StringTable.GetString(24288))
         AddData("pgbackpos", "", StringTable.GetString(24288))
@@ -141,6 +141,7 @@ Partial Public Class AlbeToFunctions
         If ReadDataItem.Read() Then
             setupxml = ReadData("data.xml")
         End If
+        CloseData()
 
 
     End Sub

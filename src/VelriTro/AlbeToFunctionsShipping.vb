@@ -92,7 +92,7 @@ Partial Public Class AlbeToFunctions
             formerror = StringTable.GetString(155620)
         End If
 
-        OpenSetupDataReader("SELECT * FROM tbwebsetup", "setupget")
+        OpenSetupDataReader("setupxml", "setupget")
 
         fsinterfull = ReadDataN2(StringTable.GetString(45821))
         setuptext1 = ReadData(StringTable.GetString(155721))
@@ -180,7 +180,7 @@ Partial Public Class AlbeToFunctions
 
         If strin = "noshipcost" Or strin = "1" Then
 
-            OpenSetupDataReader("SELECT * FROM tbwebsetup", "setupget")
+            OpenSetupDataReader("setupxml", "setupget")
             For Each SingleNode In setupxmlNodes
                 Try
                     strItemincost = "<setupget>" & SingleNode.SelectSingleNode("data").InnerXml & "</setupget>"
