@@ -207,6 +207,9 @@ Partial Public Class AlbeToFunctions
                 End If
             Else
                 stringtouse = checkNull(mdataset.Tables(0).Rows(0).Item(scolumnv))
+                If InStr(stringtouse, "<Merchants") = 0 Or InStr(stringtouse, "</Merchants>") = 0 Then
+                    stringtouse = "<Merchants></Merchants>"
+                End If
             End If
 
         End If

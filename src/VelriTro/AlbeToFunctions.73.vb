@@ -254,8 +254,8 @@ fenddate = savedate(fenddate)
 
 ' Only products with pdid above lastid are read, so a later call can carry on from the id this
 ' call returns.
-sqludf = " and pdgeneral.pdid > " & CStr(lastid)
-orderid = " orderdate is not null "
+sqludf = " where pdgeneral.pdid > " & CStr(lastid)
+orderid = " and orderdate is not null "
 sql = "select pdgeneral.pdid, numsold from pdgeneral" & sqludf & orderid
 ' "_AnySts_" means any order status.
 If fstatus = "_AnySts_" Then
@@ -275,13 +275,13 @@ totcnt = 0
 
 For i = 0 To fcnt - 1
 totamount = 0.0
-totcnt = Me.checkNull(ds1.Tables(0).Rows(i)("id"))
+totcnt = Me.checkNull(ds1.Tables(0).Rows(i)("pdid"))
 
 ' This inner loop runs once per order row for each product, so the work grows as products times
 ' order rows.
 For j = 0 To ocnt - 1
-ftmp = Me.checkNull(ds1.Tables(1).Rows(j)("orderid"))
-If ftmp = Me.checkNull(ds1.Tables(0).Rows(i)("id")) Then
+ftmp = Me.checkNull(ds1.Tables(1).Rows(j)("pdprodid"))
+If ftmp = Me.checkNull(ds1.Tables(0).Rows(i)("pdid")) Then
 totamount = totamount + Me.checkNullN(ds1.Tables(1).Rows(j)("sold"))
 End If
 Next

@@ -72,10 +72,10 @@ Inherits System.Web.UI.Page
 
         If MasterFunctions.dbtype = "sql" Then
             sSql = "SELECT " & sSql & " " & sSql1 & " FROM " & ftable & " " & sSql2 & " ORDER BY " & sSql1 & " " & irowfetch
-            strselect = "SELECT * FROM " & ftable & " " & sSql2 & ""
+            strselect = "SELECT COUNT(*) FROM " & ftable & " " & sSql2 & ""
         Else
             sSql = "SELECT " & sSql & " FROM " & ftable & " " & sSql2 & " " & irowfetch
-            strselect = "SELECT * FROM " & ftable & " " & sSql2 & ""
+            strselect = "SELECT COUNT(*) FROM " & ftable & " " & sSql2 & ""
         End If
 
         Dim ipagecount As String = getrequest("page")
