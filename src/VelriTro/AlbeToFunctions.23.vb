@@ -160,20 +160,20 @@ Partial Public Class AlbeToFunctions
 
         If id = 0 Then
             If ztype = "cart" Then
-                OpenDataWriter("select * from [cart] where cartid=''")
+                OpenDataWriter("cart")
             Else
-                OpenDataWriter("select * from [cartorder] where cartid=''")
+                OpenDataWriter("cartorder")
             End If
 
             AddData("cartid", pcartid, "text")
-            AddData("itemid", itemid, "number")
-            AddData("price", showprice2, "number")
-            AddData("itemqty_", adprice, "number")
-            AddData("additional", showadditional, "number")
-            AddData("discounted", precid, "number")
+            AddData("itemid", itemid, "d")
+            AddData("price", showprice2, "d")
+            AddData("itemqty_", adprice, "d")
+            AddData("additional", showadditional, "d")
+            AddData("discounted", precid, "d")
             AddData("showoption2", showoption2, "text")
             AddData("itemcode", Left(attachtxt & vbCrLf & showoption, 255), "text")
-            AddData("showoptiondata", theid, "number")
+            AddData("showoptiondata", theid, "d")
             AddData("attachtxt2", addtxt, "text")
             AddData("taxable", taxable, "text")
             cartitemid = SaveData()
