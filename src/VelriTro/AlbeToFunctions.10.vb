@@ -23,7 +23,7 @@ Partial Public Class AlbeToFunctions
         getConfigSettings()
         doEnforceAdminssl()
 
-        If getWebConfigSetting("membersarea") = aspdemodtn Then
+        If getWebConfigSetting("demomode") = aspdemodtn Then
             demomode = aspxtrue
             nextpagefunction = "pdadminmanage.aspx?Function=load"
         Else
@@ -205,7 +205,7 @@ Partial Public Class AlbeToFunctions
         pddownloadsfolder = fixfolderpaths(pddownloadsfolder, urlslash & "pddownload" & urlslash)
 
         currrate = 1.0
-        If getWebConfigSetting("membersarea") = aspdemodtn Then
+        If getWebConfigSetting("demomode") = aspdemodtn Then
             shopdemomode = aspxtrue
         End If
     End Sub

@@ -171,7 +171,7 @@ Partial Public Class AlbeToFunctions
         Else
             ' Listed fields get fixed values; a later match overwrites an earlier one, and the
             ' InStr checks match any field containing the text.
-            If demomode = "yes" And adminlevel > -1 Then
+            If demomode = "YES" And adminlevel > -1 Then
                 ' this is deliberate obfuscation in the demo mode so login info cannot be hacked
                 ReadData = ""
                 If sfield = StringTable.GetString(22154) Then ReadData = StringTable.GetString(22171)

@@ -122,7 +122,7 @@ Partial Public Class AlbeToFunctions
         AddDatafields = New ArrayList
         AddDatavalues = New ArrayList
         AddDatatypes = New ArrayList
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "This function is disabled in demo mode."
         End If
 
@@ -139,7 +139,7 @@ Partial Public Class AlbeToFunctions
         End If
         SaveData = ""
         setPDshopculture()
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "This function is disabled in demo mode."
             Return ""
         End If

@@ -116,7 +116,7 @@ Partial Public Class AlbeToFunctions
 
 #Region "SQL Execute"
     Sub sqlexecute(ByVal strin As String)
-        If demomode = "T" Then
+        If demomode = "YES" Then
             If InStr(strin, "create table") Then
                 formerror = "Sorry, create table is not allowed in demo mode." : Exit Sub
             End If
@@ -194,7 +194,7 @@ Partial Public Class AlbeToFunctions
         Dim stask As String = ""
         Dim cmd As Data.OleDb.OleDbCommand
         Dim saveNewrecord, newID As Integer
-        If demomode = "T" Then
+        If demomode = "YES" Then
             formerror = "Sorry, modify data is not allowed in demo mode.<br>"
             Return 0
         End If

@@ -20,7 +20,7 @@ Partial Public Class AlbeToFunctions
                 OpenDataReader("select * from Orders where orderid = " & zorderid)
             End If
             If ReadDataItem.Read Then
-                If demomode = "X" And adminlevel > -1 Then
+                If demomode = "YES" And adminlevel > -1 Then
                     sBillName = "Angela Demouser"
                     sBillCompany = "DemoCompany"
                     sBillcity = "Washington"

@@ -267,7 +267,7 @@ Partial Public Class AlbeToFunctions
         AddDatatypes = New ArrayList
         writingpdsetup = 1
         ' Demo mode only records the error; the lists and writingpdsetup are still set.
-        If demomode = "yes" Then
+        If demomode = "YES" Then
             formerror = "Demo Mode on - No Writes allowed"
         End If
     End Sub

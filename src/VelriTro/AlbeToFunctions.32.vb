@@ -86,7 +86,7 @@ Partial Public Class AlbeToFunctions
 
         ' With no email set, or in demo mode, orders are matched by account number alone.
         ' Otherwise the email must match too.
-        If checkNull(sEmail) = "" Or demomode = "OK" Then
+        If checkNull(sEmail) = "" Or demomode = "YES" Then
             sSQL = StringTable.GetString(133554) & scustomerid & StringTable.GetString(133631)
         Else
             sSQL = "select zorderid, cdateordered, " _
@@ -150,7 +150,7 @@ Partial Public Class AlbeToFunctions
         ' when scustomerid is 0. In any other combination sSQL stays "".
         If zorderid = 0 And scustomerid > 0 Then
 
-            If checkNull(sEmail) = "" Or demomode = "OK" Then
+            If checkNull(sEmail) = "" Or demomode = "YES" Then
                 sSQL = StringTable.GetString(134424) & scustomerid
             Else
                 'force a check on email

@@ -28,7 +28,7 @@ Partial Public Class AlbeToFunctions
         AddDatavalues = New ArrayList
         AddDatatypes = New ArrayList
         writingxmldata = 1
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "<font color=red><P><B><center>Demo mode is turned on : updates are not permitted</center></B></P></font>"
         End If
     End Sub
@@ -36,7 +36,7 @@ Partial Public Class AlbeToFunctions
     Function SaveXmlData() As String
         writingxmldata = 0
 
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "<font color=red><P><B><center>Demo mode is turned on : updates are not permitted</center></B></P></font>"
             SaveXmlData = 0
             Exit Function
@@ -168,7 +168,7 @@ Partial Public Class AlbeToFunctions
     Function SaveSetupData() As String
 
         writingpdsetup = 0
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "<font color=red><P><B><center>Demo mode is turned on : updates are not permitted</center></B></P></font>"
             SaveSetupData = 0
             Exit Function

@@ -122,7 +122,7 @@ Partial Public Class AlbeToFunctions
                     adminuserid = CInt(Me.ReadDataN(pdcFieldNameADID))
                     adminlevel = curadminlevel
                     If Me.ReadData(pdcFieldNameADUserName) = "demo" Then
-                        demomode = "Y"
+                        demomode = "YES"
                     End If
                 Else
                     CloseData()
@@ -144,7 +144,7 @@ Partial Public Class AlbeToFunctions
         End If
 
         ' if demomode then remove write access
-        If demomode = "Y" Then
+        If demomode = "YES" Then
             formerror = "Demo Mode - Write Access Blocked"
             Dim errflag As Integer
             errflag = 0

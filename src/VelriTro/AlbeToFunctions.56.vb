@@ -155,9 +155,9 @@ Partial Public Class AlbeToFunctions
         Dim dataset1 As DataSet
         Dim temp As String
 
-        ' Only the exact value "yes" skips copying; in that case no rows are written and the
+        ' Demo mode ("YES") skips copying; in that case no rows are written and the
         ' caller gets the source id back as if it were the copy.
-        If demomode = "yes" Then
+        If demomode = "YES" Then
             makecopyofitem = fitemid
         Else
 

@@ -32,9 +32,9 @@ Partial Public Class AlbeToFunctions
 
         Dim tDataSet As New DataSet
         Dim displaydemo As String = ""
-        ' demomode must be exactly "1". It also sets formerror, so a returned view can come with
+        ' It also sets formerror, so a returned view can come with
         ' formerror set.
-        If demomode = "1" Then
+        If demomode = "YES" Then
             displaydemo = "(DEMO) "
             formerror = StringTable.GetString(211794)
         End If

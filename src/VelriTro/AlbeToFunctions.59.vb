@@ -51,7 +51,7 @@ Partial Public Class AlbeToFunctions
     ''' getimenustyle get an empty string back instead of a rebuild.
     ''' </summary>
     Public Sub clearpdshopcache()
-        If demomode = "yes" Then Exit Sub
+        If demomode = "YES" Then Exit Sub
         HttpContext.Current.Cache("cacheFullCustomSec") = ""
         HttpContext.Current.Cache("cacheFCssline") = ""
         HttpContext.Current.Cache("cacheFCssmenuline") = ""
@@ -128,7 +128,7 @@ Partial Public Class AlbeToFunctions
 
 
     Public Sub dbformat()
-        If demomode = "yes" Then
+        If demomode = "YES" Then
             formerror = "This operation cannot be performed in demo mode"
         Else
             ' Order matters: the schema is formatted, then default data is loaded, then it is
@@ -142,7 +142,7 @@ Partial Public Class AlbeToFunctions
     End Sub
 
     Public Function testdb() As String
-        If demomode = "yes" Then
+        If demomode = "YES" Then
             formerror = "This operation cannot be performed in demo mode"
             Return ""
         End If

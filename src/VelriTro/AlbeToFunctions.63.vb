@@ -21,7 +21,7 @@ Partial Public Class AlbeToFunctions
 
     Sub importstates(ByVal imptype As String)
         ' Demo mode only adds a message and leaves the database untouched.
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = formerror + "not available in demomode"
             Exit Sub
         End If

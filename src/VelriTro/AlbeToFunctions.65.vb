@@ -259,7 +259,7 @@ Partial Public Class AlbeToFunctions
             End If
         End If
 
-        If formerror = "" And strongpasswords = "y" And demomode <> "y" And IsNumeric(tempuserid) Then
+        If formerror = "" And strongpasswords = "y" And demomode <> "YES" And IsNumeric(tempuserid) Then
             If tempdemo = "" Then
                 Dim tempfailedminutes As Integer = getCurrentMinutes() + 129600
                 OpenDataWriter("select * from adminusers where adminuserid=" & tempuserid)
@@ -274,7 +274,7 @@ Partial Public Class AlbeToFunctions
             End If
         End If
 
-        If admintimeout = "y" And demomode <> "y" And IsNumeric(tempuserid) Then
+        If admintimeout = "y" And demomode <> "YES" And IsNumeric(tempuserid) Then
             If tempfailedtimeout <> "" Then
                 If getCurrentMinutes() < CInt(tempfailedtimeout) Then
                     Dim tempdiff As Integer = CInt(tempfailedtimeout) - getCurrentMinutes()
@@ -301,7 +301,7 @@ Partial Public Class AlbeToFunctions
         If formerror = "" Then
             OpenDataWriter("select * from adminusers where adminuserid=" & tempuserid)
 
-            If demomode = "y" Then
+            If demomode = "YES" Then
                 tempsessiondemo = "y"
                 tempnewdayofyear = tempdayofyear
             Else
@@ -326,7 +326,7 @@ Partial Public Class AlbeToFunctions
             If tempsessiondemo = "y" Then
                 demomode = "n"
                 Call SaveData()
-                demomode = "y"
+                demomode = "YES"
             Else
                 Call SaveData()
             End If

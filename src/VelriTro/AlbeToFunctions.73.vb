@@ -188,7 +188,7 @@ End Function
 ''' also sets adminlevel to 0.
 ''' </summary>
 Public Sub dorecryptstart(fnewkey As String)
-    If demomode = "Y" Then
+    If demomode = "YES" Then
           adminlevel = 0
           formerror = "Sorry, admin options are not available on our on-line demonstration."
     Else
@@ -206,7 +206,7 @@ End Sub
 ''' </summary>
 Public Function dorecrypt(fmaxno As Integer) As Boolean
 Dim mycleanup As Boolean
-    If demomode = "Y" Then
+    If demomode = "YES" Then
           adminlevel = 0
           formerror = "Sorry, admin options are not available on our on-line demonstration."
 mycleanup = False
@@ -224,7 +224,7 @@ Return MasterFunctions.dorecrypt(fmaxno)
 End Function
 
 Public Sub dorecryptcleanup()
-    If demomode = "Y" Then
+    If demomode = "YES" Then
           adminlevel = 0
           formerror = "Sorry, admin options are not available on our on-line demonstration."
     Else

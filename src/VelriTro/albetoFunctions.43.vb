@@ -40,7 +40,7 @@ Partial Public Class AlbeToFunctions
         Return fdata
     End Function
     Sub performImport()
-        If demomode = "Yes" Then
+        If demomode = "YES" Then
             formerror = "Import disabled in demo mode."
             Exit Sub
         End If

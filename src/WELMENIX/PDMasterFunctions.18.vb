@@ -15,9 +15,9 @@ Partial Public Class PDMasterFunctions
     ''' earlier rows first.
     ''' </summary>
     Public Sub importcountries()
-        ' Only the exact lowercase string "true" blocks the import. Any other value, including
-        ' "True", lets the delete and refill go ahead.
-        If demomode = "true" Then
+        ' Demo mode ("YES") blocks the import; any other value lets the delete and refill go
+        ' ahead.
+        If demomode = "YES" Then
             ' Messages are appended rather than assigned, so text already in formerror is kept in
             ' front of this one.
             formerror &= "This feature is disabled in demo mode."

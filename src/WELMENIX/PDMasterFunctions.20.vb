@@ -16,7 +16,7 @@ Partial Public Class PDMasterFunctions
     Public Sub dbtransform()
         ' In demo mode nothing is read or written. Only the admin level is dropped and the refusal
         ' message set.
-        If demomode = "1" Then
+        If demomode = "YES" Then
             adminlevel = 0
             formerror = "Database updates disabled in demo mode"
         Else

@@ -16,7 +16,7 @@ Partial Public Class PDMasterFunctions ' DATA analysis
     Const cPDDBTypeSQL As String = "SQLSERVER"
     Const cPDDBTypeAccess As String = "msaccess"
     Const cPDDBTypeFB As String = "firebird"
-    Const cPDTrue As String = "1"
+    Const cPDTrue As String = "YES"
     Const cPDDispMsgNoAddUpdtInDemo As String = "Sorry, no changes can be saved while in demo mode."
     Const cCFieldID As String = "pditem.pdi_id"
 

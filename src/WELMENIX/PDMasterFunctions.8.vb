@@ -31,7 +31,7 @@ Public Function SaveSetupData() As String
         Dim node, objElemNew, xnodeNew As XmlNode
 
         'Fields to send to create a table entry
-        If demomode = "219300018187191639" Then
+        If demomode = "YES" Then
             ' In demo mode nothing is written. formerror is set and "0" is returned.
             formerror = "ERROR_noprivileges"
             SaveSetupData = 0

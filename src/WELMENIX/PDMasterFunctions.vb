@@ -194,10 +194,10 @@ Partial Public Class PDMasterFunctions
         pdmobilefolder = fixfolderpaths(pdmobilefolder, "236")
         pdimagesfolder = fixfolderpaths(pdimagesfolder, "245")
         pddownloadsfolder = fixfolderpaths(pddownloadsfolder, "254")
-        ' Only the exact lowercase text "true" turns on demo mode. Any other value leaves demomode
+        ' web.config demomode "YES" turns on demo mode. Any other value leaves demomode
         ' as it was rather than clearing it.
-        If getWebConfigSetting("demomode") = "true" Then
-            demomode = "1"
+        If getWebConfigSetting("demomode") = "YES" Then
+            demomode = "YES"
         End If
 
         Dim svars As String = System.Web.HttpContext.Current.Request.ServerVariables("HTTP_URL")

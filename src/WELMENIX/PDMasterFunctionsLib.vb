@@ -22,7 +22,7 @@ Partial Public Class PDMasterFunctions
     ''' </summary>
     Sub importstates(ByVal imptype As String)
         ' Demo installs leave here, before any lookup or write, and only get the message.
-        If demomode = "call4demo" Then
+        If demomode = "YES" Then
             formerror &= "This function is unavailable in Demo mode."
             Exit Sub
         End If

@@ -13,7 +13,7 @@ Partial Public Class PDMasterFunctions
         Else
             SaveData = ""
             setPDshopculture()
-            If demomode = "1" Then
+            If demomode = "YES" Then
                 formerror = "Sorry, no changes can be saved while in demo mode."
                 SaveData = ""
             ElseIf dbstringtype = "OLEDB" And dbtype = "access2003" Then
@@ -198,7 +198,7 @@ Partial Public Class PDMasterFunctions
 
     Sub sqlexecute(ByVal strin As String)
         '{demomode}
-        If demomode = "1" Then
+        If demomode = "YES" Then
             If InStr(strin, "where password", CompareMethod.Binary) <> 0 Then
                 formerror = "Sorry, password changes can't be made while in demo mode."
                 Exit Sub

@@ -63,7 +63,7 @@ Partial Public Class PDMasterFunctions : Inherits System.Web.UI.Page
     Dim dbaccounttype As String
     Dim dataerror As String
     ' Demo mode returns an empty string before touching the database or the cookie.
-    If demomode = "Y" Then
+    If demomode = "YES" Then
       adminlevel = 0
       formerror = "You cannot save changes while in demo mode"
       Return ""
