@@ -23,7 +23,7 @@ Partial Public Class AlbeToFunctions
             dv2 = bindthissql_ODBC(d2, fsql)
         ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             dv2 = bindthissql_OLEDB(d2, fsql)
-        ElseIf MasterFunctions.dbstringtype = "SQL" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             dv2 = bindthissql_SQL(d2, fsql)
         End If
         Return dv2
@@ -59,7 +59,7 @@ Partial Public Class AlbeToFunctions
             rtn = getScalar_ODBC(ssql)
         ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             rtn = getScalar_OLEDB(ssql)
-        ElseIf MasterFunctions.dbstringtype = "SQL" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             rtn = getScalar_SQL(ssql)
         End If
         Return rtn

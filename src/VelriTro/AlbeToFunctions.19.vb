@@ -143,7 +143,7 @@ Partial Public Class AlbeToFunctions
             formerror = "This function is disabled in demo mode."
             Return ""
         End If
-        If MasterFunctions.dbstringtype = "oledb" And MasterFunctions.dbtype = "sql" Then
+        If MasterFunctions.dbstringtype = "OLEDB" And MasterFunctions.dbtype = "sqlserver" Then
             Return CStr(SaveDataParameters())
         End If
         sfields = CType(AddDatafields.ToArray(GetType(String)), String())
@@ -231,11 +231,11 @@ Partial Public Class AlbeToFunctions
             sql = "insert into " & AddDatatable & " (" & sdata & ") values (" & sdata2 & ")"
         End If
 
-        If MasterFunctions.dbstringtype = "odbc" Then
+        If MasterFunctions.dbstringtype = "ODBC" Then
             Return SaveData_ODBC(dotask, sql)
-        ElseIf MasterFunctions.dbstringtype = "oledb" Then
+        ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             Return SaveData_OLEDB(dotask, sql)
-        ElseIf MasterFunctions.dbstringtype = "sql" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             Return SaveData_SQL(dotask, sql)
         End If
         Return SaveData

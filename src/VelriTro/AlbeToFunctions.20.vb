@@ -39,7 +39,7 @@ Partial Public Class AlbeToFunctions
             FillDataSet_ODBC(ds, sSql, dtname)
         ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             FillDataSet_OLEDB(ds, sSql, dtname)
-        ElseIf MasterFunctions.dbstringtype = "SQLClient" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             FillDataSet_SQL(ds, sSql, dtname)
         End If
     End Sub
@@ -64,7 +64,7 @@ Partial Public Class AlbeToFunctions
             FillDataSet2_ODBC(ds, sSql, dtname, sSql2, dtname2)
         ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             FillDataSet2_OLEDB(ds, sSql, dtname, sSql2, dtname2)
-        ElseIf MasterFunctions.dbstringtype = "SQLClient" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             FillDataSet2_SQL(ds, sSql, dtname, sSql2, dtname2)
         End If
     End Sub
@@ -95,7 +95,7 @@ Partial Public Class AlbeToFunctions
             FillDataSetPaged_ODBC(ds, sSql, dtname, dcurrentpage, dpagesize)
         ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             FillDataSetPaged_OLEDB(ds, sSql, dtname, dcurrentpage, dpagesize)
-        ElseIf MasterFunctions.dbstringtype = "SQLClient" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             FillDataSetPaged_SQL(ds, sSql, dtname, dcurrentpage, dpagesize)
         End If
     End Sub
@@ -125,7 +125,7 @@ Partial Public Class AlbeToFunctions
             sqlexecute_ODBC(strin)
         ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             sqlexecute_OLEDB(strin)
-        ElseIf MasterFunctions.dbstringtype = "SQLClient" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             sqlexecute_SQL(strin)
         End If
     End Sub
@@ -166,7 +166,7 @@ Partial Public Class AlbeToFunctions
             sqlexecutenotry_ODBC(strin)
         ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             sqlexecutenotry_OLEDB(strin)
-        ElseIf MasterFunctions.dbstringtype = "SQLClient" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             sqlexecutenotry_SQL(strin)
         End If
     End Sub
@@ -217,7 +217,7 @@ Partial Public Class AlbeToFunctions
         End If
         Dim startdelimit As String
         Dim enddelimit As String
-        If MasterFunctions.dbtype = "Access" Then
+        If MasterFunctions.dbtype = "msaccess" Then
             startdelimit = "" : enddelimit = ""
         Else
             startdelimit = "#" : enddelimit = "#"

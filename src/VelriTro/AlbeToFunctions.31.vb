@@ -45,7 +45,7 @@ Partial Public Class AlbeToFunctions
             arrTemp = Split(keywords, "'")
             strStringText = ""
             Dim swn As String
-            If MasterFunctions.dbtype = "SQL" Then swn = "N" Else swn = ""
+            If MasterFunctions.dbtype = "sqlserver" Then swn = "N" Else swn = ""
             k = 0
             For j = 0 To UBound(arrTemp)
                 arrTemp(j) = FormatSqlText(Trim(arrTemp(j))) & ""

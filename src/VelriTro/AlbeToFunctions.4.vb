@@ -147,7 +147,7 @@ Partial Public Class AlbeToFunctions
 
         Dim strSQLinsert As String
 
-        If MasterFunctions.dbtype = "access" Then
+        If MasterFunctions.dbtype = "msaccess" Then
             strSQLinsert = "update " & scolumnf & " set " & scolumnv & " = '" & stringtosave _
                 & "' where id=" & scolumni
         Else If MasterFunctions.dbtype = "oracle" Then
@@ -292,7 +292,7 @@ Partial Public Class AlbeToFunctions
 
         Dim strSQLinsert As String
 
-        If MasterFunctions.dbtype = "access" Then
+        If MasterFunctions.dbtype = "msaccess" Then
             strSQLinsert = "update pdsetup set " & scolumnv & " = '" & stringtosave _
                 & "' where id=1"
         Else If MasterFunctions.dbtype = "oracle" Then

@@ -133,7 +133,7 @@ Partial Public Class AlbeToFunctions
 
 #Region " Fix SQL date "
     Function fixsqldate(ByVal sdatein As String) As String
-        If MasterFunctions.dbtype = "SQL" Then
+        If MasterFunctions.dbtype = "sqlserver" Then
             fixsqldate = "'" & sdatein & "'"
         Else
             fixsqldate = "#" & sdatein & "#"

@@ -185,7 +185,7 @@ Partial Public Class AlbeToFunctions
         Dim newp As Integer = ffordercounter + 1
         Dim sqlstring As String
 
-        If MasterFunctions.dbtype = "sql" Then
+        If MasterFunctions.dbtype = "sqlserver" Then
             sqlstring = "update addresses set ordercounter=" & newp
         Else
             sqlstring = "update addresses set ordercounter=" & newp

@@ -286,9 +286,9 @@ totamount = totamount + Me.checkNullN(ds1.Tables(1).Rows(j)("sold"))
 End If
 Next
 
-If MasterFunctions.dbtype = "SQL" Then
+If MasterFunctions.dbtype = "sqlserver" Then
 sql = "update pdgeneral set numsold = " & CStr(totamount) & " where pdid = " & CStr(totcnt)
-ElseIf MasterFunctions.dbtype = "ACCESS" Then
+ElseIf MasterFunctions.dbtype = "msaccess" Then
 sql = "update pdgeneral set numsold = " & CStr(totamount) & " where pdid = " & CStr(totcnt)
 Else
 sql = "update pdgeneral set numsold = " & CStr(totamount) & " where pdid = " & CStr(totcnt)

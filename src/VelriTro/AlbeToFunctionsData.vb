@@ -51,7 +51,7 @@ Inherits System.Web.UI.Page
         End If
 
         If searchcriteria = "" Then
-            If MasterFunctions.dbtype = "sql" Then
+            If MasterFunctions.dbtype = "sqlserver" Then
                 irowfetch = "TOP 100 *"
             Else
                 irowfetch = "*"
@@ -70,7 +70,7 @@ Inherits System.Web.UI.Page
             sSql2 = sSql2 & " AND fDeleted=0 AND fonsite=1"
         End If
 
-        If MasterFunctions.dbtype = "sql" Then
+        If MasterFunctions.dbtype = "sqlserver" Then
             sSql = "SELECT " & sSql & " " & sSql1 & " FROM " & ftable & " " & sSql2 & " ORDER BY " & sSql1 & " " & irowfetch
             strselect = "SELECT * FROM " & ftable & " " & sSql2 & ""
         Else

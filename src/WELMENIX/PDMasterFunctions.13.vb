@@ -114,7 +114,7 @@ Partial Public Class PDMasterFunctions
             mySchemaTable = getDBschema_ODBC(ssqlin)
         ElseIf dbstringtype = "OLEDB" Then
             mySchemaTable = getDBschema_OLEDB(ssqlin)
-        ElseIf dbstringtype = "SQL" Then
+        ElseIf dbstringtype = "SQLSERVER" Then
             mySchemaTable = getDBschema_SQL(ssqlin)
         End If
         getDBschema = mySchemaTable
@@ -165,7 +165,7 @@ Partial Public Class PDMasterFunctions
             If ftype = "adCurrency" Then getColumnType = "currency"
             If ftype = "adSingle" Then getColumnType = "real"
             If ftype = "adLongVarWChar" Then getColumnType = "varchar(MAX)"
-        ElseIf dbstringtype = "SQL" Then
+        ElseIf dbstringtype = "SQLSERVER" Then
             If ftype = "adVarWChar" Then getColumnType = "int"
             If ftype = "adDate" Then getColumnType = "varchar(250)"
             If ftype = "adBigInt" Then getColumnType = "smalldatetime"
@@ -183,7 +183,7 @@ Partial Public Class PDMasterFunctions
 
         ' This runs after the provider branch, so for Access databases these mappings replace the
         ' ones set above.
-        If dbtype = "ACCESS" Then
+        If dbtype = "msaccess" Then
             If ftype = "adInteger" Then
                 getColumnType = "varchar(250)"
                 ' Only a column named exactly "id" keeps int. Other integer columns become

@@ -145,7 +145,7 @@ Partial Public Class PDMasterFunctions
                                 sqlstr1 = "MD5"
                             End If
                         End If
-                        If dbtype = "mssql" Then
+                        If dbtype = "sqlserver" Then
                             sql = "update " & tablename & " set cardno1='" & sqlstr & "',cardnoaes='" & cardfld & "',cardnohash='" & hashfld & "',passtype='" & sqlstr1 & "' where recno=" & datno
                         Else
                             sql = "update " & tablename & " set cardno1='" & sqlstr & "',cardnoaes='" & cardfld & "',cardnohash='" & hashfld & "',passtype='" & sqlstr1 & "' where recno=" & datno
@@ -158,7 +158,7 @@ Partial Public Class PDMasterFunctions
                             sqlstr = FixcryptAP(pdcrypt(cardnum))
                             cardfld = ""
                         End If
-                        If dbtype = "mssql" Then
+                        If dbtype = "sqlserver" Then
                             sql = "update " & tablename & " set userpass='" & sqlstr & "',userpassaes='" & cardfld & "' where recno=" & datno
                         Else
                             sql = "update " & tablename & " set userpass='" & sqlstr & "',userpassaes='" & cardfld & "' where recno=" & datno
@@ -176,9 +176,9 @@ Partial Public Class PDMasterFunctions
                 Dim tempstr2 As String
                 tempstr2 = pdcrypt(cardnum)
                 tempstr = FixcryptAP(tempstr2)
-                If dbtype = "mssql" Then
+                If dbtype = "sqlserver" Then
                     sql = "update " & tablename & " set " & fieldname & "='" & tempstr & "' where recno=" & datno
-                ElseIf dbtype = "access" Then
+                ElseIf dbtype = "msaccess" Then
                     sql = "update " & tablename & " set " & fieldname & "='" & tempstr & "' where recno=" & datno
                 Else
                     sql = "update " & tablename & " set " & fieldname & "='" & tempstr & "' where recno=" & datno

@@ -157,7 +157,7 @@ Public Function SaveSetupData() As String
             strxml = Me.FormatSqlText(strxml)
         End If
 
-        If dbtype = "MSSQL" Then
+        If dbtype = "sqlserver" Then
             ' The N prefix makes SQL Server treat the literal as Unicode.
             strfields = "Update " & stable & " set " & stable & " = N'" & strxml & "' where PDid =1"
         ElseIf dbtype = "MSSQL2000" Then

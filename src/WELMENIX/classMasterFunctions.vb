@@ -78,7 +78,7 @@ Partial Public Class PDMasterFunctions : Inherits System.Web.UI.Page
     dbtestcodes = "xx"
     dataerror = ""
     'Set SQL
-    If dbtype = "sql" Then
+    If dbtype = "sqlserver" Then
       setuptable = "pdsetuptable"
     ElseIf dbtype = "sqloledb" Then
       setuptable = "pdsetuptable"
