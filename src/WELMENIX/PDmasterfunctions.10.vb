@@ -63,17 +63,17 @@ Partial Public Class PDMasterFunctions
                         ElseIf DatatypeArr(i) = "checkbox" Then
                             savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & checkNullN(DatafieldArr(i)) & ", "
                         ElseIf DatatypeArr(i) = "date" Then
-                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & savedate(DatafieldArr(i)) & ", "
+                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "='" & savedate(DatafieldArr(i)) & "', "
                         ElseIf DatatypeArr(i) = "password" Then
                             If dbtype = "access2007" Then
-                                savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & "" & FixcryptAP(DatafieldArr(i)) & "" & ", "
+                                savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & "'" & FixcryptAP(DatafieldArr(i)) & "'" & ", "
                             Else
-                                savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & FixcryptAP(DatafieldArr(i)) & ", "
+                                savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "='" & FixcryptAP(DatafieldArr(i)) & "', "
                             End If
                         ElseIf dbtype = "access2007" Then
-                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & "" & FormatSqlText(DatafieldArr(i)) & "" & ", "
+                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & "'" & FormatSqlText(DatafieldArr(i)) & "'" & ", "
                         Else
-                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & FormatSqlText(DatafieldArr(i)) & ", "
+                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "='" & FormatSqlText(DatafieldArr(i)) & "', "
                         End If
                     Next i
                     savestring = Microsoft.VisualBasic.Left(savestring, Len(savestring) - 2)
@@ -88,17 +88,17 @@ Partial Public Class PDMasterFunctions
                         ElseIf DatatypeArr(i) = "checkbox" Then
                             savestring2 = savestring2 & "" & checkNullN(DatafieldArr(i)) & ", "
                         ElseIf DatatypeArr(i) = "date" Then
-                            savestring2 = savestring2 & "" & savedate(DatafieldArr(i)) & ", "
+                            savestring2 = savestring2 & "'" & savedate(DatafieldArr(i)) & "', "
                         ElseIf DatatypeArr(i) = "password" Then
                             If dbtype = "access2007" Then
-                                savestring2 = savestring2 & "" & FixcryptAP(DatafieldArr(i)) & ", "
+                                savestring2 = savestring2 & "'" & FixcryptAP(DatafieldArr(i)) & "', "
                             Else
-                                savestring2 = savestring2 & "" & FixcryptAP(DatafieldArr(i)) & ", "
+                                savestring2 = savestring2 & "'" & FixcryptAP(DatafieldArr(i)) & "', "
                             End If
                         ElseIf dbtype = "access2007" Then
-                            savestring2 = savestring2 & "" & FormatSqlText(DatafieldArr(i)) & ", "
+                            savestring2 = savestring2 & "'" & FormatSqlText(DatafieldArr(i)) & "', "
                         Else
-                            savestring2 = savestring2 & "" & FormatSqlText(DatafieldArr(i)) & ", "
+                            savestring2 = savestring2 & "'" & FormatSqlText(DatafieldArr(i)) & "', "
                         End If
                     Next i
                     savestring = Microsoft.VisualBasic.Left(savestring, Len(savestring) - 2)
