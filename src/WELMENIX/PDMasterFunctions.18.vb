@@ -281,11 +281,11 @@ Partial Public Class PDMasterFunctions
                 AddData("code", code, "S")
                 ' Every country gets the same sort order of zero, so sortorder on its own does not
                 ' decide the order in which countries are listed.
-                AddData("sortorder", 0, "N")
+                AddData("sortorder", 0, "number")
                 ' The compare is exact and case-sensitive, so only the lowercase "uk" entry gets
                 ' gst set to 1. All other rows are saved without any gst value from this method.
                 If code = "uk" Then
-                    AddData("gst", 1, "N")
+                    AddData("gst", 1, "number")
                 End If
                 ' The value returned by SaveData is stored in tmp but never checked, and the loop
                 ' continues with the next entry either way.

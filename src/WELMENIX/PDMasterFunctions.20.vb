@@ -44,7 +44,7 @@ Partial Public Class PDMasterFunctions
                         AddData("fieldname", ds6.Tables(0).Rows(i).Item("fieldname"), False)
                         AddData("fieldtitle", ds6.Tables(0).Rows(i).Item("fieldtitle"), False)
                         Dim newid As String = SaveData()
-                        If checkNull(ds6.Tables(0).Rows(i).Item("attributes")) = "" Then
+                        If checkNull(ds6.Tables(0).Rows(i).Item("attributes")) <> "" Then
                             OpenDataWriter("pdattribute")
 
                             AddData("attributename", ds6.Tables(0).Rows(i).Item("attributes"), "other")
@@ -52,10 +52,9 @@ Partial Public Class PDMasterFunctions
                             Dim attrid As Integer = SaveData()
                             ' Doubling single quotes keeps a quote inside the field name within
                             ' the string literal.
-                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''")
+                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "' and attributename='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("attributes")), "'", "''") & "'"
                             Dim ds5 As New DataSet
-                            ' Options are selected by field name alone, so each of the three
-                            ' attribute blocks copies the same option set.
+                            ' Options are selected by field name and this attribute's name.
                             FillDataSet(ds5, optsql, StringTable.GetString(43482))
                             For j As Integer = 0 To ds5.Tables(0).Rows.Count - 1
                                 OpenDataWriter("pdattributeoption")
@@ -66,20 +65,20 @@ Partial Public Class PDMasterFunctions
                                 AddData(StringTable.GetString(31539), ds5.Tables(0).Rows(j).Item(StringTable.GetString(31539)), False)
                                 ' Every copied option gets these same fixed values. Its tie to the
                                 ' new attribute is the attrid saved just above.
-                                AddData("pdattribute_id", 0, False)
-                                AddData("pdfields_id", 1, False)
-                                AddData("pdattribute_pdattributeoption", attrid, False)
+                                AddData("pdattribute_id", 0, "number")
+                                AddData("pdfields_id", 1, "number")
+                                AddData("pdattribute_pdattributeoption", attrid, "number")
                                 Dim newid6 As String = SaveData()
                             Next
                         End If
                         ' Same steps as above, for the second attribute column.
-                        If checkNull(ds6.Tables(0).Rows(i).Item("attributetwo")) = "" Then
+                        If checkNull(ds6.Tables(0).Rows(i).Item("attributetwo")) <> "" Then
                             OpenDataWriter("pdattribute")
 
                             AddData("attributename", ds6.Tables(0).Rows(i).Item("attributetwo"), "other")
                             AddData("fieldname", ds6.Tables(0).Rows(i).Item("fieldname"), False)
                             Dim attrid As Integer = SaveData()
-                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''")
+                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "' and attributename='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("attributetwo")), "'", "''") & "'"
                             Dim ds5 As New DataSet
                             FillDataSet(ds5, optsql, StringTable.GetString(43482))
                             For j As Integer = 0 To ds5.Tables(0).Rows.Count - 1
@@ -89,20 +88,20 @@ Partial Public Class PDMasterFunctions
                                 AddData("fieldname", ds5.Tables(0).Rows(j).Item("fieldname"), False)
                                 AddData(StringTable.GetString(31373), ds5.Tables(0).Rows(j).Item(StringTable.GetString(31373)), False)
                                 AddData(StringTable.GetString(31539), ds5.Tables(0).Rows(j).Item(StringTable.GetString(31539)), False)
-                                AddData("pdattribute_id", 0, False)
-                                AddData("pdfields_id", 1, False)
-                                AddData("pdattribute_pdattributeoption", attrid, False)
+                                AddData("pdattribute_id", 0, "number")
+                                AddData("pdfields_id", 1, "number")
+                                AddData("pdattribute_pdattributeoption", attrid, "number")
                                 Dim newid6 As String = SaveData()
                             Next
                         End If
                         ' Same steps again, for the third attribute column.
-                        If checkNull(ds6.Tables(0).Rows(i).Item("attributethree")) = "" Then
+                        If checkNull(ds6.Tables(0).Rows(i).Item("attributethree")) <> "" Then
                             OpenDataWriter("pdattribute")
 
                             AddData("attributename", ds6.Tables(0).Rows(i).Item("attributethree"), "other")
                             AddData("fieldname", ds6.Tables(0).Rows(i).Item("fieldname"), False)
                             Dim attrid As Integer = SaveData()
-                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''")
+                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "' and attributename='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("attributethree")), "'", "''") & "'"
                             Dim ds5 As New DataSet
                             FillDataSet(ds5, optsql, StringTable.GetString(43482))
                             For j As Integer = 0 To ds5.Tables(0).Rows.Count - 1
@@ -112,9 +111,9 @@ Partial Public Class PDMasterFunctions
                                 AddData("fieldname", ds5.Tables(0).Rows(j).Item("fieldname"), False)
                                 AddData(StringTable.GetString(31373), ds5.Tables(0).Rows(j).Item(StringTable.GetString(31373)), False)
                                 AddData(StringTable.GetString(31539), ds5.Tables(0).Rows(j).Item(StringTable.GetString(31539)), False)
-                                AddData("pdattribute_id", 0, False)
-                                AddData("pdfields_id", 1, False)
-                                AddData("pdattribute_pdattributeoption", attrid, False)
+                                AddData("pdattribute_id", 0, "number")
+                                AddData("pdfields_id", 1, "number")
+                                AddData("pdattribute_pdattributeoption", attrid, "number")
                                 Dim newid6 As String = SaveData()
                             Next
                         End If
