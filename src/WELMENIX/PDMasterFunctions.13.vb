@@ -166,17 +166,17 @@ Partial Public Class PDMasterFunctions
             If ftype = "adSingle" Then getColumnType = "real"
             If ftype = "adLongVarWChar" Then getColumnType = "varchar(MAX)"
         ElseIf dbstringtype = "SQLSERVER" Then
-            If ftype = "adVarWChar" Then getColumnType = "int"
-            If ftype = "adDate" Then getColumnType = "varchar(250)"
-            If ftype = "adBigInt" Then getColumnType = "smalldatetime"
+            If ftype = "adVarWChar" Then getColumnType = "varchar(250)"
+            If ftype = "adDate" Then getColumnType = "smalldatetime"
+            If ftype = "adBigInt" Then getColumnType = "int"
             If ftype = "adDecimal" Then getColumnType = "currency"
-            If ftype = "adLongVarWChar" Then getColumnType = "real"
+            If ftype = "adLongVarWChar" Then getColumnType = "varchar(MAX)"
             If ftype = "DBTYPE_WVARCHAR" Then getColumnType = "varchar(MAX)"
         Else
             If ftype = "DBTYPE_I4" Then getColumnType = "int"
-            If ftype = "adCurrency" Then getColumnType = "varchar(250)"
+            If ftype = "adCurrency" Then getColumnType = "currency"
             If ftype = "adDate" Then getColumnType = "smalldatetime"
-            If ftype = "adDBTimeStamp" Or ftype = "DBTYPE_DATE" Then getColumnType = "currency"
+            If ftype = "adDBTimeStamp" Or ftype = "DBTYPE_DATE" Then getColumnType = "smalldatetime"
             If ftype = "DBTYPE_R4" Then getColumnType = "real"
             If ftype = "DBTYPE_WLONGVARCHAR" Then getColumnType = "varchar(MAX)"
         End If
@@ -185,15 +185,12 @@ Partial Public Class PDMasterFunctions
         ' ones set above.
         If dbtype = "msaccess" Then
             If ftype = "adInteger" Then
-                getColumnType = "varchar(250)"
-                ' Only a column named exactly "id" keeps int. Other integer columns become
-                ' varchar(250).
-                If fname = "id" Then getColumnType = "int"
+                getColumnType = "int"
             End If
-            If ftype = "adDecimal" Or ftype = "DBTYPE_CURRENCY" Then getColumnType = "real"
-            If ftype = "adDate" Then getColumnType = "smalldatetime"
-            If ftype = "DBTYPE_DECIMAL" Then getColumnType = "varchar(MAX)"
-            If ftype = "adCurrency" Or ftype = "DBTYPE_DBTIMESTAMP" Then getColumnType = "currency"
+            If ftype = "adDecimal" Or ftype = "DBTYPE_CURRENCY" Then getColumnType = "currency"
+            If ftype = "adDate" Or ftype = "DBTYPE_DBTIMESTAMP" Then getColumnType = "smalldatetime"
+            If ftype = "DBTYPE_DECIMAL" Then getColumnType = "currency"
+            If ftype = "adCurrency" Then getColumnType = "currency"
         End If
 
     End Function
