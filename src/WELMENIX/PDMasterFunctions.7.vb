@@ -158,10 +158,10 @@ Public Function getversion() As String
     Public Sub OpenSetupDataWriter(stable As String, snodes As String)
         AddDatatable = stable
         If snodes = "" Then
-            Adddatanode = "ROOT"
+            Adddatanode = "Merchants"
         Else
             'allow for non-standard root nodes
-            Adddatanode = "/ROOT/" & snodes
+            Adddatanode = "Merchants/" & snodes
         End If
         AddDatafields = New ArrayList()
         AddDatavalues = New ArrayList()
@@ -176,10 +176,10 @@ Public Function getversion() As String
   Public Sub OpenXmlDataWriter(stable As String, scolumn As String, snodes As String, sid As Integer)
         AddDatatable = stable & "/" & scolumn & "/" & sid
         If snodes = "" Then
-            Adddatanode = "ROOT"
+            Adddatanode = "Merchants"
         Else
             'allow for non-standard root nodes
-            Adddatanode = "/ROOT/" & snodes
+            Adddatanode = "Merchants/" & snodes
         End If
         AddDatafields = New ArrayList()
         AddDatavalues = New ArrayList()
@@ -237,9 +237,9 @@ Public Function getversion() As String
             FillDataSet(rssetup, lquery, "price2")
             If rssetup.Tables(0).Rows.Count > 0 Then
                 dataresult = checkNull(rssetup.Tables(0).Rows(0).Item(datacolumn))
-                If InStr(dataresult, "W") = 0 Or InStr(dataresult, "ROOT") = 0 Then
+                If InStr(dataresult, "<Merchants") = 0 Or InStr(dataresult, "</Merchants>") = 0 Then
                     'missing or invalid root;
-                    dataresult = "<ROOT></ROOT>"
+                    dataresult = "<Merchants></Merchants>"
                 End If
             End If
             xmldoc = New XmlDocument()
@@ -312,7 +312,7 @@ Public Function getversion() As String
             If dbtype = cPDDBTypeAccess Then
                 savecode = "update " & ltable & " set [" & datacolumn & "]='" & Xmlstring & "'   Where pditem.pdi_id=" & did
             ElseIf dbtype = cPDDBTypeFB Then
-                savecode = "update " & ltable & " set [" & datacolumn & "]=CAST('" & Xmlstring & "'   Where pditem.pdi_id=" & did
+                savecode = "update " & ltable & " set [" & datacolumn & "]='" & Xmlstring & "'   Where pditem.pdi_id=" & did
             Else
                 savecode = "update " & ltable & " set [" & datacolumn & "]='" & Xmlstring & "'   Where pditem.pdi_id=" & did
             End If

@@ -56,26 +56,25 @@ Public Function SaveSetupData() As String
             End If
         Next
 
-        ' The row with PDid 1 must already exist. Without it strxmlb stays empty and LoadXml
-        ' raises.
+        ' The row with PDid 1 must already exist; without it the update changes nothing.
         strfields = "select * from " & stable & " where PDid =1"
         ds = New DataSet
         FillDataSet(ds, strfields, "D")
         If ds.Tables(0).Rows.Count > 0 Then
             If AddDatatable = "PDmerchantdata" Then
-                If dbcryptxml = "xml" Then
+                If dbcryptxml = "none" Then
                     strxmlb = Me.checkNull(ds.Tables(0).Rows(0).Item(stable))
                 Else
                     strxmlb = Me.pdcrypt(ds.Tables(0).Rows(0).Item(stable))
                 End If
-                ' Merchant text that lacks the Merchants root, for example after decrypting,
-                ' restarts as an empty document, and the save then replaces the stored data.
-                If InStr(strxmlb, "<Merchants") = 0 Or InStr(strxmlb, "</Merchants>") = 0 Then
-                    strxmlb = "<Merchants></Merchants>"
-                End If
             Else
                 strxmlb = Me.checkNull(ds.Tables(0).Rows(0).Item(stable))
             End If
+        End If
+        ' Text that lacks the Merchants root, for example after decrypting,
+        ' restarts as an empty document, and the save then replaces the stored data.
+        If InStr(strxmlb, "<Merchants") = 0 Or InStr(strxmlb, "</Merchants>") = 0 Then
+            strxmlb = "<Merchants></Merchants>"
         End If
 
         xmldoc = New XmlDocument
@@ -146,7 +145,7 @@ Public Function SaveSetupData() As String
 
         ' make the xml string sql ready
         If AddDatatable = "PDmerchantdata" Then
-            If dbcryptxml = "xml" Then
+            If dbcryptxml = "none" Then
                 strxml = Me.FormatSqlText(strxml)
             Else
                 ' The encrypted merchant text goes through FixcryptAP after pdcrypt, in that
@@ -196,8 +195,8 @@ Public Function SaveSetupData() As String
         If sxmldata = "" Or IsDBNull(sxmldata) Then
             OpenDataReader("select * from " & strin & " where PDid =1")
             If ReadDataItem.Read Then
-                If strin = "PDmerchantdata" And dbcryptxml <> "xml" Then
-                    ' Only merchant data is decrypted here, and only when dbcryptxml is not "xml".
+                If strin = "PDmerchantdata" And dbcryptxml <> "none" Then
+                    ' Only merchant data is decrypted here, and only when dbcryptxml is not "none".
                     sxmldata = Me.pdcrypt(ReadData(strin))
                 Else
                     sxmldata = ReadData(strin)
