@@ -191,8 +191,8 @@ Partial Public Class AlbeToFunctions
 
         savecardcodes = getWebConfigSetting("savecardcodes")
 
-        crypttype = getWebConfigSetting("crypttype")
-        passtype = getWebConfigSetting("passtype")
+        crypttype = getWebConfigSetting("adminencryption")
+        passtype = getWebConfigSetting("adminpasswords")
 
         ' Normalizing after every folder is read lets a missing config entry fall back to its
         ' default.

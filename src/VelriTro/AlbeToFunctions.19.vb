@@ -88,7 +88,7 @@ Partial Public Class AlbeToFunctions
                 AddDatatypes.Add("x")
                 AddDatafields.Add("password_salt")
                 AddDatavalues.Add(MasterFunctions.password_saltvalue)
-                AddDatatypes.Add("d")
+                AddDatatypes.Add("x")
                 AddDatafields.Add("password_des")
                 AddDatavalues.Add(MasterFunctions.password_desvalue)
                 AddDatatypes.Add("x")

@@ -197,6 +197,7 @@ Public Sub dorecryptstart(fnewkey As String)
           formerror = "For site security reasons your administrator has disabled the encryption key recrypt tool and clear logs tool."
        Else
            MasterFunctions.dorecryptstart(fnewkey)
+           formerror = MasterFunctions.formerror
        End If
     End If
 End Sub
@@ -216,7 +217,8 @@ mycleanup = False
           formerror = "For site security reasons your administrator has disabled the encryption key recrypt tool and clear logs tool."
         mycleanup = False
        Else
-Return MasterFunctions.dorecrypt(fmaxno)
+mycleanup = MasterFunctions.dorecrypt(fmaxno)
+formerror = MasterFunctions.formerror
        End If
     End If
     Return mycleanup
@@ -233,6 +235,7 @@ Public Sub dorecryptcleanup()
           formerror = "For site security reasons your administrator has disabled the encryption key recrypt tool and clear logs tool."
        Else
            MasterFunctions.dorecryptcleanup()
+           formerror = MasterFunctions.formerror
        End If
     End If
 

@@ -121,21 +121,21 @@ Partial Public Class PDMasterFunctions
 
     Public Sub dorecryptstart(ByVal fnewkey As String)
         ' AddData calls take effect only once SaveData runs after them.
-        OpenSetupDataWriter("sysfiles/setup.asp", "Setup file for AlbeTo 10.0")
+        OpenSetupDataWriter("setup", "AlbeTo")
 
-        ' The last-run markers restart at 1, while the totals below restart at 0.
-        AddData("lastrecycleday", 1, "f")
-        AddData("lastrecyclemonth", 1, "f")
-        AddData("lastsendmail", 1, "f")
-        AddData("numworkstepsdone", 1, "f")
-        AddData("downloadvisits", 1, "f")
+        ' The table markers restart at 1, the batch counts below at 0, and the new key is kept.
+        AddData("maxno1", 1, "f")
+        AddData("maxno2", 1, "f")
+        AddData("maxno3", 1, "f")
+        AddData("maxno4", 1, "f")
+        AddData("maxusers", 1, "f")
 
-        AddData("downloadstotal", 0, "f")
-        AddData("orderstotal", 0, "f")
-        AddData("downloadstoday", 0, "f")
-        AddData("downloadsmonth", 0, "f")
-        AddData("ordersyesterday", 0, "f")
-        AddData("productversion", fnewkey, "text")
+        AddData("hold1", 0, "f")
+        AddData("hold2", 0, "f")
+        AddData("hold3", 0, "f")
+        AddData("hold4", 0, "f")
+        AddData("holduser", 0, "f")
+        AddData("tempcryptpass", fnewkey, "text")
 
         SaveData()
     End Sub

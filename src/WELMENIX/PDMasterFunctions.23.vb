@@ -82,19 +82,16 @@ Partial Public Class PDMasterFunctions
         End If
         Dim sql As String
         If fieldname = "cardno1" Then
-            ' Only the userpass query orders by recno. The saved marker comes from the last row
-            ' processed, not from the highest recno read.
-            sql = "select * from " & tablename & " where recno>" & maxno & " and cardno1>0"
+            ' The saved marker comes from the last row processed, so every query orders by recno.
+            sql = "select * from " & tablename & " where recno>=" & maxno & " and cardno1<>'' order by recno"
         ElseIf fieldname = "userpass" Then
-            sql = "select * from " & tablename & " where recno>" & maxno & " order by recno"
+            sql = "select * from " & tablename & " where recno>=" & maxno & " order by recno"
         Else
-            sql = "select recno," & fieldname & " from " & tablename & " where recno>" & maxno & " and " & fieldname & "<>''"
+            sql = "select recno," & fieldname & " from " & tablename & " where recno>=" & maxno & " and " & fieldname & "<>'' order by recno"
         End If
         Dim carddata As New DataSet()
         FillDataSet(carddata, sql, "cards")
         Dim maxi As Integer = carddata.Tables(0).Rows.Count
-        ' With fmaxno at zero no row is processed, and the marker below is reset to 0 as if the
-        ' table were finished.
         If maxi > fmaxno Then maxi = fmaxno
         Dim randomgen As Random = New Random()
         Dim datno As Integer = 0
@@ -133,7 +130,7 @@ Partial Public Class PDMasterFunctions
                         Else
                             ' Exactly one of cardno1 and cardnoaes is filled, and the other is
                             ' cleared.
-                            If crypttype = "CryptoJS" Then
+                            If crypttype = "TripleDES" Then
                                 sqlstr = ""
                                 cardfld = FixcryptAP(EncryptTripleDES(cardnum))
                                 hashfld = ""
@@ -146,12 +143,12 @@ Partial Public Class PDMasterFunctions
                             End If
                         End If
                         If dbtype = "sqlserver" Then
-                            sql = "update " & tablename & " set cardno1='" & sqlstr & "',cardnoaes='" & cardfld & "',cardnohash='" & hashfld & "',passtype='" & sqlstr1 & "' where recno=" & datno
+                            sql = "update " & tablename & " set cardno1='" & sqlstr & "',cardno1text='" & cardfld & "',cardnohash='" & hashfld & "',passtype='" & sqlstr1 & "' where recno=" & datno
                         Else
-                            sql = "update " & tablename & " set cardno1='" & sqlstr & "',cardnoaes='" & cardfld & "',cardnohash='" & hashfld & "',passtype='" & sqlstr1 & "' where recno=" & datno
+                            sql = "update " & tablename & " set cardno1='" & sqlstr & "',cardno1text='" & cardfld & "',cardnohash='" & hashfld & "',passtype='" & sqlstr1 & "' where recno=" & datno
                         End If
                     Else
-                        If crypttype = "CryptoJS" Then
+                        If crypttype = "TripleDES" Then
                             sqlstr = ""
                             cardfld = FixcryptAP(EncryptTripleDES(cardnum))
                         Else
@@ -159,9 +156,9 @@ Partial Public Class PDMasterFunctions
                             cardfld = ""
                         End If
                         If dbtype = "sqlserver" Then
-                            sql = "update " & tablename & " set userpass='" & sqlstr & "',userpassaes='" & cardfld & "' where recno=" & datno
+                            sql = "update " & tablename & " set userpass='" & sqlstr & "',userpasstext='" & cardfld & "' where recno=" & datno
                         Else
-                            sql = "update " & tablename & " set userpass='" & sqlstr & "',userpassaes='" & cardfld & "' where recno=" & datno
+                            sql = "update " & tablename & " set userpass='" & sqlstr & "',userpasstext='" & cardfld & "' where recno=" & datno
                         End If
                     End If
                     sqlexecute(sql)
@@ -190,14 +187,14 @@ Partial Public Class PDMasterFunctions
             ' For example, hold1 = 40 and a batch of 25 rows saves hold1 = 65.
             holdnew += 1
         Next i
-        If maxi = 0 Then
+        If carddata.Tables(0).Rows.Count = 0 Then
             OpenSetupDataWriter("setup", "AlbeTo")
             AddData(maxkey, 0, "a")
             SaveData()
             dorecrypt = True
         Else
             OpenSetupDataWriter("setup", "AlbeTo")
-            ' The next call selects from recno > datno + 1.
+            ' The next call selects from recno >= datno + 1.
             AddData(maxkey, datno + 1, "a")
             AddData(holdkey, holdnew, "a")
             SaveData()

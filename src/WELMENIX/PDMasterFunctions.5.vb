@@ -59,7 +59,7 @@ Partial Public Class PDMasterFunctions
 	End Sub
 	Public Function pdcrypt(ByRef thestr) As String
 		Dim mycryptpass As String
-		If usetempcryptpass = "Y" Then
+		If usetempcryptpass = "yes" Then
 			mycryptpass = tempcryptpass
 		Else
 			mycryptpass = getWebConfigSetting("pdshopcryptpass")
@@ -115,7 +115,7 @@ Partial Public Class PDMasterFunctions
 	End Function
 	Public Function EncryptTripleDES(ByVal Plaintext As String) As String
 		Dim mycryptpass As String
-		If usetempcryptpass = "Y" Then
+		If usetempcryptpass = "yes" Then
 			mycryptpass = tempcryptpass
 		Else
 			mycryptpass = getWebConfigSetting("pdshopcryptpass")
@@ -135,7 +135,7 @@ Partial Public Class PDMasterFunctions
 	End Function
 	Public Function DecryptTripleDES(ByVal base64Text As String) As String
 		Dim mycryptpass As String
-		If usetempcryptpass = "Y" Then
+		If usetempcryptpass = "yes" Then
 			mycryptpass = tempcryptpass
 		Else
 			mycryptpass = getWebConfigSetting("pdshopcryptpass")
@@ -205,13 +205,13 @@ Partial Public Class PDMasterFunctions
 		Using randclass As RandomNumberGenerator = RandomNumberGenerator.Create()
 			randclass.GetBytes(saltbytes)
 		End Using
-		If strina = "hash" And passtype = "b" Then
+		If strina = "password" And passtype = "up" Then
 			password_saltvalue = CType(1 + (BitConverter.ToUInt32(saltbytes, 0) Mod 8999999UI), String) + ""
 			password_hashvalue = sha256hash(password_saltvalue, strinb)
 			password_desvalue = ""
 			other_encvalue = ""
 			other_desvalue = ""
-		ElseIf strina = "hash" And crypttype = "TripleDES" Then
+		ElseIf strina = "password" And crypttype = "TripleDES" Then
 			password_saltvalue = "verified||"
 			password_hashvalue = ""
 			password_desvalue = EncryptTripleDES(strinb)

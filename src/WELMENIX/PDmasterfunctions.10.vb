@@ -125,19 +125,19 @@ Partial Public Class PDMasterFunctions
     Public Function passwordverified(ByVal ftable As String, ByVal fid As String, ByVal fpassword As String) As Boolean
         Dim storedpassword As String
         Dim salt As String
-        Dim forum_id As String
+        Dim storedhash As String
         Dim blnVerified As Boolean = False
         If Not IsNumeric(fid) Then
             Return False
         End If
-        OpenDataReader("SELECT salt, forum_id, user_password from " & ftable & " WHERE forum_id = " & fid)
+        OpenDataReader("SELECT password_hash, password_salt, password, password_des from " & ftable & " WHERE adminuserid = " & fid)
         If ReadDataItem.read() Then
-            salt = ReadData("salt")
-            forum_id = ReadData("forum_id")
-            If salt = "" Then
-                storedpassword = ReadDataX("user_password")
+            salt = ReadData("password_salt")
+            storedhash = ReadData("password_hash")
+            If storedhash = "" Then
+                storedpassword = ReadDataX("password")
                 If storedpassword = fpassword Then blnVerified = True
-            ElseIf salt = sha256hash(forum_id, fpassword) Then
+            ElseIf storedhash = sha256hash(salt, fpassword) Then
                 blnVerified = True
             End If
         Else
