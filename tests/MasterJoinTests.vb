@@ -26,4 +26,38 @@ Public Class MasterJoinTests
         master.OpenXmlDataWriter("pditem", "xmldata", "Shop", 1)
         Assert.Equal(1, doc.SelectNodes(master.Adddatanode).Count)
     End Sub
+
+    <Fact>
+    Public Sub PasswordFieldIsHashedWithItsSalt()
+        master.passtype = "up"
+        master.AddData_Encrypt("password", "secret")
+        Assert.Equal(master.sha256hash(master.password_saltvalue, "secret"), master.password_hashvalue)
+        Assert.NotEqual("", master.password_saltvalue)
+    End Sub
+
+    <Fact>
+    Public Sub RecryptStartPassesTheDemoRefusalBack()
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.MasterFunctions = master
+        albe.pdrecrypttool = "Y"
+        master.demomode = "YES"
+        albe.dorecryptstart("newkey")
+        Assert.Equal("ERROR_noprivileges", albe.formerror)
+    End Sub
+    <Fact>
+    Public Sub DemoValueSetAtStartBlocksWrites()
+        master.demomode = "YES"
+        master.SaveData()
+        Assert.Equal("Sorry, no changes can be saved while in demo mode.", master.formerror)
+        master.dbtransform()
+        Assert.Equal("Database updates disabled in demo mode", master.formerror)
+        master.formerror = ""
+        master.importcountries()
+        master.importstates("0")
+        Assert.Equal("This feature is disabled in demo mode.This function is unavailable in Demo mode.", master.formerror)
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.demomode = "YES"
+        albe.OpenDataWriter("orders")
+        Assert.Equal("This function is disabled in demo mode.", albe.formerror)
+    End Sub
 End Class
