@@ -44,7 +44,7 @@ Partial Public Class PDMasterFunctions
 
         fArray5.Add("")
         For k = 1 To 4
-            fArray5.Add("Deliverable" & k)
+            fArray5.Add("deliverable" & k)
         Next
 
         For k = 1 To 10

@@ -118,7 +118,7 @@ Partial Public Class PDMasterFunctions
         CloseData()
 
         'get defualt stateid if exists
-        OpenDataReader("select id from state where code='AK'") 'set this to your stateid
+        OpenDataReader("select id from state where code='AL'") 'set this to your stateid
         If CallByName(ReadDataItem, StringTable.GetString(1488), CallType.Get) Then
             stateid = ReadDataN("id")
         Else
@@ -131,8 +131,8 @@ Partial Public Class PDMasterFunctions
             For i = 0 To countries.Count - 1
                 ' An entry without "; " gives a one-element array, and itmarr(1) then throws.
                 itmarr = Split(countries(i), "; ")
-                itmname = itmarr(1)
-                itmcode = itmarr(0)
+                itmname = itmarr(0)
+                itmcode = itmarr(1)
                 OpenDataWriter("country")
                 AddData("name", itmname, StringTable.GetString(24288))
                 AddData("code", itmcode, StringTable.GetString(24288))
@@ -142,9 +142,9 @@ Partial Public Class PDMasterFunctions
             Next
             For i = 0 To stateitms.Count - 1
                 itmarr = Split(stateitms(i), "; ")
-                itmname = itmarr(1)
-                itmcode = itmarr(0)
-                OpenDataWriter("country")
+                itmname = itmarr(0)
+                itmcode = itmarr(1)
+                OpenDataWriter("state")
                 AddData("name", itmname, StringTable.GetString(24288))
                 AddData("code", itmcode, StringTable.GetString(24288))
                 AddData("display_order", 0, StringTable.GetString(2182))
@@ -156,17 +156,16 @@ Partial Public Class PDMasterFunctions
         If imptype = 1 Then
             For i = 0 To countries.Count - 1
                 itmarr = Split(countries(i), "; ")
-                itmname = itmarr(1)
-                itmcode = itmarr(0)
-                ' The UPDATE hits every row with this code. "American Samoa" is in both lists, so
-                ' the state loop runs after this one and leaves stateid on those rows.
+                itmname = itmarr(0)
+                itmcode = itmarr(1)
+                ' The UPDATE hits every row with this code.
                 sqlexecute("update country set tax=" & cntrid & " where code='" & itmcode & "'")
             Next
             For i = 0 To stateitms.Count - 1
                 itmarr = Split(stateitms(i), "; ")
-                itmname = itmarr(1)
-                itmcode = itmarr(0)
-                sqlexecute("update country set tax=" & stateid & " where code='" & itmcode & "'")
+                itmname = itmarr(0)
+                itmcode = itmarr(1)
+                sqlexecute("update state set tax=" & stateid & " where code='" & itmcode & "'")
             Next
             ' Runs after both loops, so it only sees rows the two loops did not set.
             sqlexecute(StringTable.GetString(35866))

@@ -70,7 +70,7 @@ Partial Public Class PDMasterFunctions
             Try
                 ' Records where this lookup fails are skipped. fxmldata only serves as text to
                 ' search for allowed tag names below.
-                fxmldata = fxmldata & F3.ChildNodes(fnode).InnerXML & ""
+                fxmldata = fxmldata & F3(fnode).InnerXml & ""
             Catch
             End Try
         Next
@@ -138,7 +138,7 @@ Partial Public Class PDMasterFunctions
             If fieldlist.Count > 0 Then
                 ' Both the tblSystem credentials and the tblMailer settings go to the mailer setup
                 ' record.
-                OpenSetupDataWriter("tblMailer", "mailer")
+                OpenSetupDataWriter(ffield, "mailer")
                 For F2 = 0 To fieldlist.Count - 1
                     AddData(fieldlist(F2), valuelist(F2), "text")
                     formerror = formerror & "<div>" & ftable & " set updated " & fieldlist(F2) & "</div>"
@@ -253,7 +253,6 @@ Partial Public Class PDMasterFunctions
             Dim rowno As String = SaveData()
 
             formerror = formerror & "<div>add new language definitions to system and set up titles</div>"
-            rowno = SaveData()
 
         End If
     End Sub
