@@ -60,4 +60,28 @@ Public Class MasterJoinTests
         albe.OpenDataWriter("orders")
         Assert.Equal("This function is disabled in demo mode.", albe.formerror)
     End Sub
+    <Fact>
+    Public Sub ResponseFilterWritesOnlyTheGivenBytes()
+        Dim sink As New System.IO.MemoryStream()
+        Dim filter As New WELMENIX.PDResponseFilter(sink, "[c]", "[h]")
+        Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes("xxxx<head>yyyy")
+        filter.Write(buffer, 4, 6)
+        Assert.Equal("[h]<head>", System.Text.Encoding.UTF8.GetString(sink.ToArray()))
+    End Sub
+
+    <Fact>
+    Public Sub WholeAndNegativeAmountsAreGrouped()
+        master.skipnumfmt = "false"
+        master.cursep1 = ","
+        master.curdec1 = "."
+        Assert.Equal("1,234,567.00", master.showNumC("1234567"))
+        Assert.Equal("1,234.50", master.showNumC("-1234.5"))
+    End Sub
+
+    <Fact>
+    Public Sub ImagesFolderDefaultHasOneTrailingSlash()
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.getConfigSettings()
+        Assert.Equal("/shopimages/", albe.pdimagesfolder)
+    End Sub
 End Class

@@ -201,7 +201,7 @@ Partial Public Class AlbeToFunctions
         pdexportfolder = fixfolderpaths(pdexportfolder, urlslash & "PDexport" & urlslash)
         pdshopfolder = fixfolderpaths(pdshopfolder, urlslash & "shop" & urlslash)
         pdmobilefolder = fixfolderpaths(pdmobilefolder, urlslash & "pdmobile" & urlslash)
-        pdimagesfolder = fixfolderpaths(pdimagesfolder, urlslash & "shopimages/" & urlslash)
+        pdimagesfolder = fixfolderpaths(pdimagesfolder, urlslash & "shopimages" & urlslash)
         pddownloadsfolder = fixfolderpaths(pddownloadsfolder, urlslash & "pddownload" & urlslash)
 
         currrate = 1.0
@@ -212,8 +212,8 @@ Partial Public Class AlbeToFunctions
 
 
     ''' <summary>
-    ''' When adminlevel is -1, the SQL text is rewritten so rows owned by the given pdadminidx are
-    ''' also returned.
+    ''' When adminlevel is -1, the SQL text is rewritten so only rows up to the edition's last
+    ''' published id are returned, as the master's OpenDataReader does.
     ''' </summary>
     Sub OpenDataReader(ByVal stable As String)
 
@@ -224,13 +224,13 @@ Partial Public Class AlbeToFunctions
             If FirstLimitCount > 0 Then ' appliesto
                 ' Replace is case-sensitive and changes every occurrence, subqueries included; a
                 ' query without " WHERE " in this exact spacing is left as is.
-                stable = Replace(stable, " WHERE ", " WHERE pdadminidx = " & FirstLimitMax & " OR ")
+                stable = Replace(stable, " WHERE ", " WHERE pdadminidx <= " & FirstLimitMax & " AND ")
             End If
             If IntSlotThree > 0 Then ' appliesto
-                stable = Replace(stable, " FROM pdstorecats WHERE ", " FROM pdstorecats WHERE pdadminidx = " & CategoryId & " OR ")
+                stable = Replace(stable, " FROM pdstorecats WHERE ", " FROM pdstorecats WHERE pdadminidx <= " & CategoryId & " AND ")
             End If
             If IntSlotFive > 0 Then ' appliesto
-                stable = Replace(stable, "WHERE pdcustid = ", "WHERE pdadminidx = " & IntSlotSix & " OR ")
+                stable = Replace(stable, "WHERE pdcustid = ", "WHERE pdadminidx <= " & IntSlotSix & " AND pdcustid = ")
             End If
         End If
 

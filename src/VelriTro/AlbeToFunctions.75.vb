@@ -29,7 +29,7 @@ Partial Public Class AlbeToFunctions
             dotaxcloudauth = 0
             exit function
         end if
-        if MasterFunctions.isFeatureReady(116350) = False then
+        if MasterFunctions.isFeatureReady(StringTable.GetString(116350)) = False then
             dotaxcloudauth = 0
             exit function
         end if
@@ -164,7 +164,7 @@ Partial Public Class AlbeToFunctions
         end if
         ' Unlike the capture path, there is no capture-flag or ship-country check, so any order
         ' with taxable items is sent.
-        if MasterFunctions.isFeatureReady(116350) = False then
+        if MasterFunctions.isFeatureReady(StringTable.GetString(116350)) = False then
             dotaxcloudreturn = 0
             exit function
         end if

@@ -29,10 +29,10 @@ Partial Public Class PDMasterFunctions
                 Dim carry5 As String
                 ' n counts the integer digits and n2 the whole text. The fraction is taken as
                 ' everything after a one-character separator.
-                n = Len(Int(numin) & "")
+                n = Len(Fix(numin) & "")
                 n2 = Len(numin & "")
                 carry1 = ""
-                carry0 = Int(numin) & ""
+                carry0 = Fix(numin) & ""
                 For n1 = 0 To n
                     carry1 = Right(Left(carry0, n - n1), 1) & carry1
                     ' A group separator goes in after every third digit from the right, but never
@@ -46,7 +46,7 @@ Partial Public Class PDMasterFunctions
                 If (n2 > n) Then
                     carry5 = carry1 & curdec1 & Right(numin, n2 - n - 1)
                 Else
-                    carry5 = numin & curdec1 & "00"
+                    carry5 = carry1 & curdec1 & "00"
                 End If
                 If Left(Right(carry5, 2), 1) = curdec1 Then carry5 = carry5 & "0"
                 ' Every "-" is removed, so the output carries no sign.

@@ -26,11 +26,11 @@ Partial Public Class PDMasterFunctions
 
         myWebRequest.Method = "POST"
         myWebRequest.ContentLength = sdata.Length
-        myWebRequest.ContentType = "text/xml"
+        myWebRequest.ContentType = "text/namevalue"
         myWebRequest.Timeout = 30000
 
         ' Left caps this header value at 30 characters.
-        myWebRequest.Headers.Add("X-VPS-Client-Timeout", Left(getlongrandseq(), 30))
+        myWebRequest.Headers.Add("X-VPS-Request-ID", Left(getlongrandseq(), 30))
         myWebRequest.Headers.Add("X-VPS-Timeout", "30")
 
         Dim myWebResponse As HttpWebResponse
@@ -57,7 +57,7 @@ Partial Public Class PDMasterFunctions
         If InStr(logname, ".") = 0 Then
             sf = logname & getrandseq() & ".txt"
         Else
-            sf = Replace(logname, ".txt", getrandseq())
+            sf = Replace(logname, ".txt", getrandseq() & ".txt")
         End If
 
 
@@ -83,7 +83,7 @@ Partial Public Class PDMasterFunctions
         If InStr(logname, ".") = 0 Then
             sf = logname & getrandseq() & ".txt"
         Else
-            sf = Replace(logname, ".txt", getrandseq())
+            sf = Replace(logname, ".txt", getrandseq() & ".txt")
         End If
 
         ' A path containing ":\" is taken as a physical path and used unchanged; any other path is
@@ -91,14 +91,14 @@ Partial Public Class PDMasterFunctions
         If InStr(logpath, ":\") = 0 Then
             logpath = fixfolderpaths(logpath, "/")
 
-            If getWebConfigSetting("") = "\" And adminlevel = -1 Then
-            ElseIf Left(logpath, 1) <> "\" And Left(logpath, 2) <> ":\" Then
-                logpath = ":\" & logpath
+            If getWebConfigSetting("UseExactAbsolutePath") = "/" And adminlevel = -1 Then
+            ElseIf Left(logpath, 1) <> "/" And Left(logpath, 3) <> "../" Then
+                logpath = "../" & logpath
             End If
 
             ' The folder is later joined directly to the file name, so it must end in a separator.
-            If Right(logpath, 1) <> "\" Then
-                logpath = logpath & "\"
+            If Right(logpath, 1) <> "/" Then
+                logpath = logpath & "/"
             End If
 
             logpath = HttpContext.Current.Server.MapPath(logpath)

@@ -187,13 +187,13 @@ Partial Public Class PDMasterFunctions
         dbcryptxml = getWebConfigSetting("dbcryptxml")
         ' Each folder is normalised only after every raw setting has been read, and it overwrites
         ' the raw value in the same field.
-        pdadminfolder = fixfolderpaths(pdadminfolder, "200")
-        pdimportfolder = fixfolderpaths(pdimportfolder, "209")
-        pdexportfolder = fixfolderpaths(pdexportfolder, "218")
-        pdshopfolder = fixfolderpaths(pdshopfolder, "227")
-        pdmobilefolder = fixfolderpaths(pdmobilefolder, "236")
-        pdimagesfolder = fixfolderpaths(pdimagesfolder, "245")
-        pddownloadsfolder = fixfolderpaths(pddownloadsfolder, "254")
+        pdadminfolder = fixfolderpaths(pdadminfolder, "/PDadmin/")
+        pdimportfolder = fixfolderpaths(pdimportfolder, "/PDimport/")
+        pdexportfolder = fixfolderpaths(pdexportfolder, "/PDexport/")
+        pdshopfolder = fixfolderpaths(pdshopfolder, "/shop/")
+        pdmobilefolder = fixfolderpaths(pdmobilefolder, "/pdmobile/")
+        pdimagesfolder = fixfolderpaths(pdimagesfolder, "/shopimages/")
+        pddownloadsfolder = fixfolderpaths(pddownloadsfolder, "/pddownload/")
         ' web.config demomode "YES" turns on demo mode. Any other value leaves demomode
         ' as it was rather than clearing it.
         If getWebConfigSetting("demomode") = "YES" Then

@@ -87,7 +87,7 @@ Partial Public Class PDMasterFunctions : Inherits System.Web.UI.Page
     End If
     'Test database connection
     Try
-      OpenDataReadernotry("Select * from setuptable")
+      OpenDataReadernotry("Select * from " & setuptable)
       dbok = "Y"
       dbtestcodes = dbtestcodes & "yy"
 
@@ -113,7 +113,7 @@ Partial Public Class PDMasterFunctions : Inherits System.Web.UI.Page
         Try
           ' Writing back the values just read checks that the table accepts updates and has both
           ' columns, without changing the data.
-          sqlexecutenotry("UPDATE setuptable SET dbschemaver=" & FormatSqlText(dbschemaver) & ", accounttype=" & dbtypever)
+          sqlexecutenotry("UPDATE " & setuptable & " SET dbschemaver=" & FormatSqlText(dbschemaver) & ", accounttype=" & dbtypever)
           dbdataok = "Y"
           dbtestcodes = dbtestcodes & "yy"
         Catch ex As Exception
@@ -132,7 +132,7 @@ Partial Public Class PDMasterFunctions : Inherits System.Web.UI.Page
     End If
     'Test sql database connection with a query
     Try
-      sqlexecutenotry("SELECT TOP 1 adminlogin FROM setuptable")
+      sqlexecutenotry("SELECT TOP 1 adminlogin FROM " & setuptable)
       success = "Y"
     Catch ex As Exception
       success = "N"
@@ -273,14 +273,14 @@ Public Class PDResponseFilter : Inherits System.IO.MemoryStream
     ' call; mixed casings or any whitespace between the two tags are not matched. The bodyhtml
     ' markup goes just before the closing form/body pair, and the headhtml markup goes before the
     ' opening head tag, not inside it.
-    Dim strBuffer As String = System.Text.Encoding.UTF8.GetString(buffer)
+    Dim strBuffer As String = System.Text.Encoding.UTF8.GetString(buffer, offset, count)
     strBuffer = Microsoft.VisualBasic.Strings.Replace(strBuffer, "</FORM></BODY>", _creditMarkup & "</FORM></BODY>")
     strBuffer = Microsoft.VisualBasic.Strings.Replace(strBuffer, "</Form></Body>", _creditMarkup & "</Form></Body>")
     strBuffer = Microsoft.VisualBasic.Strings.Replace(strBuffer, "</form></body>", _creditMarkup & "</form></body>")
     strBuffer = Microsoft.VisualBasic.Strings.Replace(strBuffer, "<head>", _creditFooterMarkup & "<head>")
     strBuffer = Microsoft.VisualBasic.Strings.Replace(strBuffer, "<HEAD>", _creditFooterMarkup & "<HEAD>")
     strBuffer = Microsoft.VisualBasic.Strings.Replace(strBuffer, "<Head>", _creditFooterMarkup & "<Head>")
-    Me._responseStream.Write(System.Text.Encoding.UTF8.GetBytes(strBuffer), offset, System.Text.Encoding.UTF8.GetByteCount(strBuffer))
+    Me._responseStream.Write(System.Text.Encoding.UTF8.GetBytes(strBuffer), 0, System.Text.Encoding.UTF8.GetByteCount(strBuffer))
 
 
   End Sub
