@@ -84,4 +84,17 @@ Public Class MasterJoinTests
         albe.getConfigSettings()
         Assert.Equal("/shopimages/", albe.pdimagesfolder)
     End Sub
+    <Fact>
+    Public Sub EveryDataBranchAnswersToOneDbstringtypeSpelling()
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.MasterFunctions = master
+        master.dbstringtype = "SQLSERVER"
+        Assert.ThrowsAny(Of InvalidOperationException)(Sub() master.getDBschema("select 1"))
+        Assert.ThrowsAny(Of InvalidOperationException)(Sub() albe.bindthissql("select 1"))
+        Assert.ThrowsAny(Of InvalidOperationException)(Sub() albe.FillDataSet(New System.Data.DataSet(), "select 1", "t"))
+        master.dbstringtype = "ODBC"
+        albe.OpenDataWriter("orders")
+        albe.AddData("qty", 1, "n")
+        Assert.Contains("SaveData_ODBC", Record.Exception(Sub() albe.SaveData()).StackTrace)
+    End Sub
 End Class
