@@ -97,4 +97,13 @@ Public Class MasterJoinTests
         albe.AddData("qty", 1, "n")
         Assert.Contains("SaveData_ODBC", Record.Exception(Sub() albe.SaveData()).StackTrace)
     End Sub
+    <Fact>
+    Public Sub DefaultXmlAddsOnlyMissingNodes()
+        master.dbDoc1 = New System.Xml.XmlDocument()
+        master.dbDoc1.LoadXml("<directories><a>1</a></directories>")
+        master.dbDoc2 = New System.Xml.XmlDocument()
+        master.dbDoc2.LoadXml("<directories><a>2</a><b>3</b></directories>")
+        master.dbxmlCompare()
+        Assert.Equal("<directories><a>1</a><b>3</b></directories>", master.dbDoc1.OuterXml)
+    End Sub
 End Class

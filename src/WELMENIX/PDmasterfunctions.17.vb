@@ -313,8 +313,9 @@ Partial Public Class PDMasterFunctions
         ' the whole tree.
         For Each aSubNode In NodeName.ChildNodes
             ' Entropy nodes are skipped at every depth, together with everything below them, so
-            ' they are never copied from the defaults file.
-            If aSubNode.Name = "entropy" Then
+            ' they are never copied from the defaults file. Text and other non-element nodes have
+            ' no path and are skipped too; an existing element keeps its stored value.
+            If aSubNode.Name = "entropy" Or aSubNode.NodeType <> XmlNodeType.Element Then
                 'never add the entropy
             Else
                 aPath = dbxmlCreatePath(aSubNode)
