@@ -212,8 +212,8 @@ Partial Public Class AlbeToFunctions
 
 
     ''' <summary>
-    ''' When adminlevel is -1, the SQL text is rewritten so only rows up to the edition's last
-    ''' published id are returned, as the master's OpenDataReader does.
+    ''' When adminlevel is -1, the SQL text is rewritten so rows owned by the given pdadminidx are
+    ''' also returned.
     ''' </summary>
     Sub OpenDataReader(ByVal stable As String)
 
@@ -224,13 +224,13 @@ Partial Public Class AlbeToFunctions
             If FirstLimitCount > 0 Then ' appliesto
                 ' Replace is case-sensitive and changes every occurrence, subqueries included; a
                 ' query without " WHERE " in this exact spacing is left as is.
-                stable = Replace(stable, " WHERE ", " WHERE pdadminidx <= " & FirstLimitMax & " AND ")
+                stable = Replace(stable, " WHERE ", " WHERE pdadminidx = " & FirstLimitMax & " OR ")
             End If
             If IntSlotThree > 0 Then ' appliesto
-                stable = Replace(stable, " FROM pdstorecats WHERE ", " FROM pdstorecats WHERE pdadminidx <= " & CategoryId & " AND ")
+                stable = Replace(stable, " FROM pdstorecats WHERE ", " FROM pdstorecats WHERE pdadminidx = " & CategoryId & " OR ")
             End If
             If IntSlotFive > 0 Then ' appliesto
-                stable = Replace(stable, "WHERE pdcustid = ", "WHERE pdadminidx <= " & IntSlotSix & " AND pdcustid = ")
+                stable = Replace(stable, "WHERE pdcustid = ", "WHERE pdadminidx = " & IntSlotSix & " OR ")
             End If
         End If
 
