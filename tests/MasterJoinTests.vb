@@ -32,7 +32,21 @@ Public Class MasterJoinTests
         master.passtype = "up"
         master.AddData_Encrypt("password", "secret")
         Assert.Equal(master.sha256hash(master.password_saltvalue, "secret"), master.password_hashvalue)
-        Assert.NotEqual("", master.password_saltvalue)
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.MasterFunctions = master
+        albe.OpenDataWriter("adminusers")
+        albe.AddData("password", "secret", "x")
+        Assert.Equal("password_salt", albe.AddDatafields(1))
+        Assert.Equal("x", albe.AddDatatypes(1))
+        Assert.Equal(master.sha256hash(albe.AddDatavalues(1), "secret"), albe.AddDatavalues(0))
+    End Sub
+
+    <Fact>
+    Public Sub RecryptKeyIsUsedWhileTheFlagIsOn()
+        master.tempcryptpass = "newkey"
+        master.usetempcryptpass = "yes"
+        Assert.NotEqual("abc", master.pdcrypt("abc"))
+        Assert.Equal("abc", master.pdcrypt(master.pdcrypt("abc")))
     End Sub
 
     <Fact>
