@@ -58,6 +58,7 @@ Public Class MasterJoinTests
         albe.dorecryptstart("newkey")
         Assert.Equal("ERROR_noprivileges", albe.formerror)
     End Sub
+
     <Fact>
     Public Sub DemoValueSetAtStartBlocksWrites()
         master.demomode = "YES"
@@ -74,6 +75,7 @@ Public Class MasterJoinTests
         albe.OpenDataWriter("orders")
         Assert.Equal("This function is disabled in demo mode.", albe.formerror)
     End Sub
+
     <Fact>
     Public Sub ResponseFilterWritesOnlyTheGivenBytes()
         Dim sink As New System.IO.MemoryStream()
@@ -98,6 +100,7 @@ Public Class MasterJoinTests
         albe.getConfigSettings()
         Assert.Equal("/shopimages/", albe.pdimagesfolder)
     End Sub
+
     <Fact>
     Public Sub EveryDataBranchAnswersToOneDbstringtypeSpelling()
         Dim albe As New VelriTro.AlbeToFunctions()
@@ -111,6 +114,7 @@ Public Class MasterJoinTests
         albe.AddData("qty", 1, "n")
         Assert.Contains("SaveData_ODBC", Record.Exception(Sub() albe.SaveData()).StackTrace)
     End Sub
+
     <Fact>
     Public Sub DefaultXmlAddsOnlyMissingNodes()
         master.dbDoc1 = New System.Xml.XmlDocument()
