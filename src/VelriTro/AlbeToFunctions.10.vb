@@ -23,7 +23,7 @@ Partial Public Class AlbeToFunctions
         getConfigSettings()
         doEnforceAdminssl()
 
-        If getWebConfigSetting("membersarea") = aspdemodtn Then
+        If getWebConfigSetting("demomode") = aspdemodtn Then
             demomode = aspxtrue
             nextpagefunction = "pdadminmanage.aspx?Function=load"
         Else
@@ -191,8 +191,8 @@ Partial Public Class AlbeToFunctions
 
         savecardcodes = getWebConfigSetting("savecardcodes")
 
-        crypttype = getWebConfigSetting("crypttype")
-        passtype = getWebConfigSetting("passtype")
+        crypttype = getWebConfigSetting("adminencryption")
+        passtype = getWebConfigSetting("adminpasswords")
 
         ' Normalizing after every folder is read lets a missing config entry fall back to its
         ' default.
@@ -201,11 +201,11 @@ Partial Public Class AlbeToFunctions
         pdexportfolder = fixfolderpaths(pdexportfolder, urlslash & "PDexport" & urlslash)
         pdshopfolder = fixfolderpaths(pdshopfolder, urlslash & "shop" & urlslash)
         pdmobilefolder = fixfolderpaths(pdmobilefolder, urlslash & "pdmobile" & urlslash)
-        pdimagesfolder = fixfolderpaths(pdimagesfolder, urlslash & "shopimages/" & urlslash)
+        pdimagesfolder = fixfolderpaths(pdimagesfolder, urlslash & "shopimages" & urlslash)
         pddownloadsfolder = fixfolderpaths(pddownloadsfolder, urlslash & "pddownload" & urlslash)
 
         currrate = 1.0
-        If getWebConfigSetting("membersarea") = aspdemodtn Then
+        If getWebConfigSetting("demomode") = aspdemodtn Then
             shopdemomode = aspxtrue
         End If
     End Sub

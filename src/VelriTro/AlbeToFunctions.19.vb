@@ -122,7 +122,7 @@ Partial Public Class AlbeToFunctions
         AddDatafields = New ArrayList
         AddDatavalues = New ArrayList
         AddDatatypes = New ArrayList
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "This function is disabled in demo mode."
         End If
 
@@ -139,11 +139,11 @@ Partial Public Class AlbeToFunctions
         End If
         SaveData = ""
         setPDshopculture()
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "This function is disabled in demo mode."
             Return ""
         End If
-        If MasterFunctions.dbstringtype = "oledb" And MasterFunctions.dbtype = "sql" Then
+        If MasterFunctions.dbstringtype = "OLEDB" And MasterFunctions.dbtype = "sqlserver" Then
             Return CStr(SaveDataParameters())
         End If
         sfields = CType(AddDatafields.ToArray(GetType(String)), String())
@@ -231,11 +231,11 @@ Partial Public Class AlbeToFunctions
             sql = "insert into " & AddDatatable & " (" & sdata & ") values (" & sdata2 & ")"
         End If
 
-        If MasterFunctions.dbstringtype = "odbc" Then
+        If MasterFunctions.dbstringtype = "ODBC" Then
             Return SaveData_ODBC(dotask, sql)
-        ElseIf MasterFunctions.dbstringtype = "oledb" Then
+        ElseIf MasterFunctions.dbstringtype = "OLEDB" Then
             Return SaveData_OLEDB(dotask, sql)
-        ElseIf MasterFunctions.dbstringtype = "sql" Then
+        ElseIf MasterFunctions.dbstringtype = "SQLSERVER" Then
             Return SaveData_SQL(dotask, sql)
         End If
         Return SaveData

@@ -28,7 +28,7 @@ Partial Public Class AlbeToFunctions
         AddDatavalues = New ArrayList
         AddDatatypes = New ArrayList
         writingxmldata = 1
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "<font color=red><P><B><center>Demo mode is turned on : updates are not permitted</center></B></P></font>"
         End If
     End Sub
@@ -36,7 +36,7 @@ Partial Public Class AlbeToFunctions
     Function SaveXmlData() As String
         writingxmldata = 0
 
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "<font color=red><P><B><center>Demo mode is turned on : updates are not permitted</center></B></P></font>"
             SaveXmlData = 0
             Exit Function
@@ -147,7 +147,7 @@ Partial Public Class AlbeToFunctions
 
         Dim strSQLinsert As String
 
-        If MasterFunctions.dbtype = "access" Then
+        If MasterFunctions.dbtype = "msaccess" Then
             strSQLinsert = "update " & scolumnf & " set " & scolumnv & " = '" & stringtosave _
                 & "' where id=" & scolumni
         Else If MasterFunctions.dbtype = "oracle" Then
@@ -168,7 +168,7 @@ Partial Public Class AlbeToFunctions
     Function SaveSetupData() As String
 
         writingpdsetup = 0
-        If demomode = "1" Then
+        If demomode = "YES" Then
             formerror = "<font color=red><P><B><center>Demo mode is turned on : updates are not permitted</center></B></P></font>"
             SaveSetupData = 0
             Exit Function
@@ -295,7 +295,7 @@ Partial Public Class AlbeToFunctions
 
         Dim strSQLinsert As String
 
-        If MasterFunctions.dbtype = "access" Then
+        If MasterFunctions.dbtype = "msaccess" Then
             strSQLinsert = "update pdsetup set " & scolumnv & " = '" & stringtosave _
                 & "' where id=1"
         Else If MasterFunctions.dbtype = "oracle" Then

@@ -188,7 +188,7 @@ End Function
 ''' also sets adminlevel to 0.
 ''' </summary>
 Public Sub dorecryptstart(fnewkey As String)
-    If demomode = "Y" Then
+    If demomode = "YES" Then
           adminlevel = 0
           formerror = "Sorry, admin options are not available on our on-line demonstration."
     Else
@@ -197,6 +197,7 @@ Public Sub dorecryptstart(fnewkey As String)
           formerror = "For site security reasons your administrator has disabled the encryption key recrypt tool and clear logs tool."
        Else
            MasterFunctions.dorecryptstart(fnewkey)
+           formerror = MasterFunctions.formerror
        End If
     End If
 End Sub
@@ -206,7 +207,7 @@ End Sub
 ''' </summary>
 Public Function dorecrypt(fmaxno As Integer) As Boolean
 Dim mycleanup As Boolean
-    If demomode = "Y" Then
+    If demomode = "YES" Then
           adminlevel = 0
           formerror = "Sorry, admin options are not available on our on-line demonstration."
 mycleanup = False
@@ -216,7 +217,8 @@ mycleanup = False
           formerror = "For site security reasons your administrator has disabled the encryption key recrypt tool and clear logs tool."
         mycleanup = False
        Else
-Return MasterFunctions.dorecrypt(fmaxno)
+mycleanup = MasterFunctions.dorecrypt(fmaxno)
+formerror = MasterFunctions.formerror
        End If
     End If
     Return mycleanup
@@ -224,7 +226,7 @@ Return MasterFunctions.dorecrypt(fmaxno)
 End Function
 
 Public Sub dorecryptcleanup()
-    If demomode = "Y" Then
+    If demomode = "YES" Then
           adminlevel = 0
           formerror = "Sorry, admin options are not available on our on-line demonstration."
     Else
@@ -233,6 +235,7 @@ Public Sub dorecryptcleanup()
           formerror = "For site security reasons your administrator has disabled the encryption key recrypt tool and clear logs tool."
        Else
            MasterFunctions.dorecryptcleanup()
+           formerror = MasterFunctions.formerror
        End If
     End If
 
@@ -286,9 +289,9 @@ totamount = totamount + Me.checkNullN(ds1.Tables(1).Rows(j)("sold"))
 End If
 Next
 
-If MasterFunctions.dbtype = "SQL" Then
+If MasterFunctions.dbtype = "sqlserver" Then
 sql = "update pdgeneral set numsold = " & CStr(totamount) & " where pdid = " & CStr(totcnt)
-ElseIf MasterFunctions.dbtype = "ACCESS" Then
+ElseIf MasterFunctions.dbtype = "msaccess" Then
 sql = "update pdgeneral set numsold = " & CStr(totamount) & " where pdid = " & CStr(totcnt)
 Else
 sql = "update pdgeneral set numsold = " & CStr(totamount) & " where pdid = " & CStr(totcnt)

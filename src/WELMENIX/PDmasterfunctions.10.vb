@@ -13,7 +13,7 @@ Partial Public Class PDMasterFunctions
         Else
             SaveData = ""
             setPDshopculture()
-            If demomode = "1" Then
+            If demomode = "YES" Then
                 formerror = "Sorry, no changes can be saved while in demo mode."
                 SaveData = ""
             ElseIf dbstringtype = "OLEDB" And dbtype = "access2003" Then
@@ -63,17 +63,17 @@ Partial Public Class PDMasterFunctions
                         ElseIf DatatypeArr(i) = "checkbox" Then
                             savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & checkNullN(DatafieldArr(i)) & ", "
                         ElseIf DatatypeArr(i) = "date" Then
-                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & savedate(DatafieldArr(i)) & ", "
+                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "='" & savedate(DatafieldArr(i)) & "', "
                         ElseIf DatatypeArr(i) = "password" Then
                             If dbtype = "access2007" Then
-                                savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & "" & FixcryptAP(DatafieldArr(i)) & "" & ", "
+                                savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & "'" & FixcryptAP(DatafieldArr(i)) & "'" & ", "
                             Else
-                                savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & FixcryptAP(DatafieldArr(i)) & ", "
+                                savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "='" & FixcryptAP(DatafieldArr(i)) & "', "
                             End If
                         ElseIf dbtype = "access2007" Then
-                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & "" & FormatSqlText(DatafieldArr(i)) & "" & ", "
+                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & "'" & FormatSqlText(DatafieldArr(i)) & "'" & ", "
                         Else
-                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "=" & FormatSqlText(DatafieldArr(i)) & ", "
+                            savestring = savestring & leftdbfield & StringArr(i) & rightdbfield & "='" & FormatSqlText(DatafieldArr(i)) & "', "
                         End If
                     Next i
                     savestring = Microsoft.VisualBasic.Left(savestring, Len(savestring) - 2)
@@ -88,17 +88,17 @@ Partial Public Class PDMasterFunctions
                         ElseIf DatatypeArr(i) = "checkbox" Then
                             savestring2 = savestring2 & "" & checkNullN(DatafieldArr(i)) & ", "
                         ElseIf DatatypeArr(i) = "date" Then
-                            savestring2 = savestring2 & "" & savedate(DatafieldArr(i)) & ", "
+                            savestring2 = savestring2 & "'" & savedate(DatafieldArr(i)) & "', "
                         ElseIf DatatypeArr(i) = "password" Then
                             If dbtype = "access2007" Then
-                                savestring2 = savestring2 & "" & FixcryptAP(DatafieldArr(i)) & ", "
+                                savestring2 = savestring2 & "'" & FixcryptAP(DatafieldArr(i)) & "', "
                             Else
-                                savestring2 = savestring2 & "" & FixcryptAP(DatafieldArr(i)) & ", "
+                                savestring2 = savestring2 & "'" & FixcryptAP(DatafieldArr(i)) & "', "
                             End If
                         ElseIf dbtype = "access2007" Then
-                            savestring2 = savestring2 & "" & FormatSqlText(DatafieldArr(i)) & ", "
+                            savestring2 = savestring2 & "'" & FormatSqlText(DatafieldArr(i)) & "', "
                         Else
-                            savestring2 = savestring2 & "" & FormatSqlText(DatafieldArr(i)) & ", "
+                            savestring2 = savestring2 & "'" & FormatSqlText(DatafieldArr(i)) & "', "
                         End If
                     Next i
                     savestring = Microsoft.VisualBasic.Left(savestring, Len(savestring) - 2)
@@ -125,19 +125,19 @@ Partial Public Class PDMasterFunctions
     Public Function passwordverified(ByVal ftable As String, ByVal fid As String, ByVal fpassword As String) As Boolean
         Dim storedpassword As String
         Dim salt As String
-        Dim forum_id As String
+        Dim storedhash As String
         Dim blnVerified As Boolean = False
         If Not IsNumeric(fid) Then
             Return False
         End If
-        OpenDataReader("SELECT salt, forum_id, user_password from " & ftable & " WHERE forum_id = " & fid)
+        OpenDataReader("SELECT password_hash, password_salt, password, password_des from " & ftable & " WHERE adminuserid = " & fid)
         If ReadDataItem.read() Then
-            salt = ReadData("salt")
-            forum_id = ReadData("forum_id")
-            If salt = "" Then
-                storedpassword = ReadDataX("user_password")
+            salt = ReadData("password_salt")
+            storedhash = ReadData("password_hash")
+            If storedhash = "" Then
+                storedpassword = ReadDataX("password")
                 If storedpassword = fpassword Then blnVerified = True
-            ElseIf salt = sha256hash(forum_id, fpassword) Then
+            ElseIf storedhash = sha256hash(salt, fpassword) Then
                 blnVerified = True
             End If
         Else
@@ -198,7 +198,7 @@ Partial Public Class PDMasterFunctions
 
     Sub sqlexecute(ByVal strin As String)
         '{demomode}
-        If demomode = "1" Then
+        If demomode = "YES" Then
             If InStr(strin, "where password", CompareMethod.Binary) <> 0 Then
                 formerror = "Sorry, password changes can't be made while in demo mode."
                 Exit Sub
