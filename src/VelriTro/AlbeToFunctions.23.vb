@@ -168,7 +168,7 @@ Partial Public Class AlbeToFunctions
             AddData("cartid", pcartid, "text")
             AddData("itemid", itemid, "d")
             AddData("price", showprice2, "d")
-            AddData("itemqty_", adprice, "d")
+            AddData("quantityrequired", adprice, "d")
             AddData("additional", showadditional, "d")
             AddData("discounted", precid, "d")
             AddData("showoption2", showoption2, "text")

@@ -145,7 +145,7 @@ Partial Public Class AlbeToFunctions
                     OpenDataWriter("orders")
                     AddFormData("notes3", fnotes3, getsystext(wslitmax255), wslitnum, 0, 255)
                     'blank out
-                    AddData("cartid", fcartid + ";", wslitnum)
+                    AddData("cartid", fcartid, wslitnum)
                     AddData("ordertotal", 0, wslitnull)
                     AddData("occurtime", 0, wslitinum)
                     AddData("chargetotal", 0, wslitnull)
