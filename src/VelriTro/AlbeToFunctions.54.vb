@@ -148,7 +148,7 @@ Partial Public Class AlbeToFunctions
         Dim fusername As String = getrequest("fusername"), fpassword As String = getrequest("fpassword")
         Dim errmsg As String
         Try
-            sqlexecutenotry("SELECT adminuserid from adminusers where adminpassword is not null")
+            sqlexecutenotry("SELECT adminuserid from adminusers where password is not null")
         Catch ex As Exception
             System.Web.HttpContext.Current.Server.ClearError()
             adminlevel = 1 : firstlogin = "yes" : Return True
