@@ -48,4 +48,34 @@ Public Class AdminJoinTests
         albe.urlen = "YES"
         Assert.Equal("https://a/admin/shoporder.aspx?t=7", albe.getadminorderlink("7"))
     End Sub
+
+    <Fact>
+    Public Sub CategoryConflictWalksUpTheParentChainByCategoryId()
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.MasterFunctions = New WELMENIX.PDMasterFunctions()
+        Dim t As New System.Data.DataTable()
+        t.Columns.Add("cat_id", GetType(Integer)) : t.Columns.Add("name") : t.Columns.Add("parentid", GetType(Integer))
+        t.Rows.Add(5, "b", 3) : t.Rows.Add(3, "a", 0)
+        albe.ReadDataItem = t.CreateDataReader()
+        Assert.NotEqual("", albe.checkforcategoryconflict(3, 5))
+        albe.ReadDataItem = t.CreateDataReader()
+        Assert.Equal("", albe.checkforcategoryconflict(7, 5))
+    End Sub
+
+    <Fact>
+    Public Sub AdminPasswordAsSavedIsWhatSignInVerifies()
+        Dim master As New WELMENIX.PDMasterFunctions()
+        master.passtype = "up"
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.MasterFunctions = master
+        albe.OpenDataWriter("adminusers where adminuserid=1")
+        albe.AddData("password", "Secret1", "x")
+        Dim t As New System.Data.DataTable()
+        For Each f In albe.AddDatafields : t.Columns.Add(CStr(f)) : Next
+        t.Rows.Add(albe.AddDatavalues.ToArray())
+        master.ReadDataItem = t.CreateDataReader()
+        Assert.True(master.passwordverified("adminusers", "1", "Secret1"))
+        master.ReadDataItem = t.CreateDataReader()
+        Assert.False(master.passwordverified("adminusers", "1", "secret1"))
+    End Sub
 End Class

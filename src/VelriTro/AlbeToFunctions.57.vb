@@ -52,7 +52,7 @@ Partial Public Class AlbeToFunctions
             OpenDataReader(sSQLFeed7 & tsubof & "")
             If ReadDataItem.Read() = True Then
                 tsubof = ReadDataN2(sSQLFeed8)
-                sstc = sstc & ".(" & ReadDataN2("options_id") & ".("
+                sstc = sstc & ".(" & ReadDataN2("cat_id") & ".("
             Else
                 tsubof = 0
             End If
