@@ -85,7 +85,7 @@ Partial Public Class AlbeToFunctions
 
         For I = 0 To atnodescount - 1
             If unode <> "" Then
-                unode = unode & Chr(34) & atnodes(I)
+                unode = unode & "/" & atnodes(I)
             Else
                 unode = unode & atnodes(I)
             End If
@@ -226,7 +226,7 @@ Partial Public Class AlbeToFunctions
 
         For I = 0 To atnodescount - 1
             If unode <> "" Then
-                unode = unode & Chr(34) & atnodes(I)
+                unode = unode & "/" & atnodes(I)
             Else
                 unode = unode & atnodes(I)
             End If
