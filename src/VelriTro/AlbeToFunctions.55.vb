@@ -32,7 +32,7 @@ Partial Public Class AlbeToFunctions
     Const pdcFieldNameLGRecId As String = "recid"
     Const pdcFieldNameLGEventNote As String = "eventnote"
     Const pdcString As String = "text"
-    Const pdcInteger As String = "d"
+    Const pdcInteger As String = "t"
 
     ' adminuser updated by verifyadminloggedin
 
