@@ -78,4 +78,16 @@ Public Class AdminJoinTests
         master.ReadDataItem = t.CreateDataReader()
         Assert.False(master.passwordverified("adminusers", "1", "secret1"))
     End Sub
+
+    <Fact>
+    Public Sub LanguageTextsComeFromTheSetupRowsLanguageColumn()
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.MasterFunctions = New WELMENIX.PDMasterFunctions()
+        Dim t As New System.Data.DataTable()
+        t.Columns.Add("langxml")
+        t.Rows.Add("<Merchants><buttons><buy>B</buy></buttons></Merchants>")
+        albe.ReadDataItem = t.CreateDataReader()
+        Assert.True(albe.openlangnode("buttons"))
+        Assert.Equal("B", albe.Readlangtag("buy"))
+    End Sub
 End Class

@@ -152,12 +152,12 @@ Partial Public Class AlbeToFunctions
         readingpdsetup = 0
     End Sub
     Public Function openlangnode(ByVal strin As String) As Boolean
-        ' The language XML is read from dbconfig once per page object; later calls only reselect
+        ' The language XML is read from the setup row once per page object; later calls only reselect
         ' the node.
         If IsNothing(langxmldoc) = True Then
-            OpenDataReader("select langvariables from dbconfig")
+            OpenDataReader("select langxml from pdsetup where id=1")
             If ReadDataItem.Read() Then
-                langxml = ReadData("langvariables")
+                langxml = ReadData("langxml")
             End If
             CloseData()
             langxmldoc = New XmlDocument()
