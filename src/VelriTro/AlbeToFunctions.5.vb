@@ -238,7 +238,7 @@ Partial Public Class AlbeToFunctions
         ' Cleared after reading the details so ASP.NET does not go on to its default error
         ' handling for this request.
         HttpContext.Current.Server.ClearError()
-        showError(1, Message, Source, "", stack)
+        showError(1, Source, Message, "", stack)
     End Sub
 
     Public Function getWebConfigSetting(ByVal strin As String) As String
