@@ -90,4 +90,14 @@ Public Class AdminJoinTests
         Assert.True(albe.openlangnode("buttons"))
         Assert.Equal("B", albe.Readlangtag("buy"))
     End Sub
+
+    <Fact>
+    Public Sub ReportDatesAreQuotedOnMysqlAndHashedOnAccess()
+        Dim albe As New VelriTro.AlbeToFunctions()
+        albe.MasterFunctions = New WELMENIX.PDMasterFunctions()
+        albe.MasterFunctions.dbtype = "mysql"
+        Assert.Equal("'2026-01-02'", albe.fixsqldate("2026-01-02"))
+        albe.MasterFunctions.dbtype = "msaccess"
+        Assert.Equal("#2026-01-02#", albe.fixsqldate("2026-01-02"))
+    End Sub
 End Class

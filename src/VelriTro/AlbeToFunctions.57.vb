@@ -133,7 +133,7 @@ Partial Public Class AlbeToFunctions
 
 #Region " Fix SQL date "
     Function fixsqldate(ByVal sdatein As String) As String
-        If MasterFunctions.dbtype = "sqlserver" Then
+        If MasterFunctions.dbtype = "sqlserver" Or MasterFunctions.dbtype = "mysql" Then
             fixsqldate = "'" & sdatein & "'"
         Else
             fixsqldate = "#" & sdatein & "#"
