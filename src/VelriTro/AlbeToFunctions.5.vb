@@ -152,12 +152,12 @@ Partial Public Class AlbeToFunctions
         readingpdsetup = 0
     End Sub
     Public Function openlangnode(ByVal strin As String) As Boolean
-        ' The language XML is read from dbconfig once per page object; later calls only reselect
+        ' The language XML is read from the setup row once per page object; later calls only reselect
         ' the node.
         If IsNothing(langxmldoc) = True Then
-            OpenDataReader("select langvariables from dbconfig")
+            OpenDataReader("select langxml from pdsetup where id=1")
             If ReadDataItem.Read() Then
-                langxml = ReadData("langvariables")
+                langxml = ReadData("langxml")
             End If
             CloseData()
             langxmldoc = New XmlDocument()
@@ -238,7 +238,7 @@ Partial Public Class AlbeToFunctions
         ' Cleared after reading the details so ASP.NET does not go on to its default error
         ' handling for this request.
         HttpContext.Current.Server.ClearError()
-        showError(1, Message, Source, "", stack)
+        showError(1, Source, Message, "", stack)
     End Sub
 
     Public Function getWebConfigSetting(ByVal strin As String) As String

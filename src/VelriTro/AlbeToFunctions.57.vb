@@ -52,7 +52,7 @@ Partial Public Class AlbeToFunctions
             OpenDataReader(sSQLFeed7 & tsubof & "")
             If ReadDataItem.Read() = True Then
                 tsubof = ReadDataN2(sSQLFeed8)
-                sstc = sstc & ".(" & ReadDataN2("options_id") & ".("
+                sstc = sstc & ".(" & ReadDataN2("cat_id") & ".("
             Else
                 tsubof = 0
             End If
@@ -133,7 +133,7 @@ Partial Public Class AlbeToFunctions
 
 #Region " Fix SQL date "
     Function fixsqldate(ByVal sdatein As String) As String
-        If MasterFunctions.dbtype = "sqlserver" Then
+        If MasterFunctions.dbtype = "sqlserver" Or MasterFunctions.dbtype = "mysql" Then
             fixsqldate = "'" & sdatein & "'"
         Else
             fixsqldate = "#" & sdatein & "#"
