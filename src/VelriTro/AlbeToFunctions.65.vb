@@ -231,7 +231,7 @@ Partial Public Class AlbeToFunctions
         tempsessionkey = ""
 
         If formerror = "" Then
-            OpenDataReader("select * from adminusers where username='" & FormatSqlText(xusername) & StringTable.GetString(24349))
+            OpenDataReader("select * from adminusers where username=" & FormatSqlText(xusername) & StringTable.GetString(24349))
             If CBool(CallByName(ReadDataItem, StringTable.GetString(1488), CallType.Get)) Then
                 tempuserid = ReadDataN("adminuserid")
                 tempfailedcount = ReadDataN("failedcount")
