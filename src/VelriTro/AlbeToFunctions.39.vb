@@ -200,7 +200,7 @@ Partial Public Class AlbeToFunctions
             Try
                 ' Any failure during the post replaces upserror and returns False before any list
                 ' is touched.
-                tReply = httppost(_baseUrl & "/shipmethods/upslookup3.aspx", upsinfo)
+                tReply = httppost(_baseUrl & "shipmethods/upslookup3.aspx", upsinfo)
             Catch ex As Exception
                 upserror = "UPS error return: " & ex.Message
                 Return False

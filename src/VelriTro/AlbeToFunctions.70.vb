@@ -115,8 +115,9 @@ Function doPayFlowPayment() As String
 	strbldr.Append(StringTable.GetString(237630) & doPayFlowEncode(stestenv))
 	strbldr.Append(StringTable.GetString(238237) & doPayFlowEncode(StringTable.GetString(21642)))
 	strbldr.Append("&ACCT=" & doPayFlowEncode(sCcardno))
-	' Month "7" or "07" and year "2027" give "0727".
-	strbldr.Append("&EXPDATE=" & doPayFlowEncode(Right("0" & sExpmonth, 2) & Right(sExpyear,2)))
+	' The month is sent as given and only the year is cut, so month "07" and year "2027" give
+	' "0727", while month "7" gives "727".
+	strbldr.Append("&EXPDATE=" & doPayFlowEncode(sExpmonth & Right(sExpyear,2)))
 	strbldr.Append("&CVV2=" & doPayFlowEncode(sCccode))
 	strbldr.Append("&AMT=" & doPayFlowEncode(dOrdergrandtotal))
 	strbldr.Append(StringTable.GetString(237879) & doPayFlowEncode(dOrderTax))
