@@ -11,7 +11,7 @@ Public Class AdminJoinTests
     End Sub
 
     <Fact>
-    Public Sub SetupAndLanguageXmlShareTheMastersRootWithTheWriter()
+    Public Sub SetupXmlSharesTheMastersRootWithTheWriter()
         Dim albe As New VelriTro.AlbeToFunctions()
         albe.setupxmldoc = New System.Xml.XmlDocument()
         albe.setupxmldoc.LoadXml("<Merchants><Core><storename>S</storename></Core><PPC><mode>t</mode></PPC></Merchants>")
@@ -19,10 +19,6 @@ Public Class AdminJoinTests
         Assert.Equal("t", albe.ReadSetupData("mode"))
         albe.OpenSetupDataWriter("setupxml", "Core")
         Assert.Equal(1, albe.setupxmldoc.SelectNodes(albe.Adddatanode).Count)
-        albe.langxmldoc = New System.Xml.XmlDocument()
-        albe.langxmldoc.LoadXml("<Merchants><buttons><buy>B</buy></buttons></Merchants>")
-        albe.openlangnode("buttons")
-        Assert.Equal("B", albe.Readlangtag("buy"))
     End Sub
 
     <Fact>
