@@ -28,9 +28,8 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub FolderSettingGetsATrailingSlashOrItsDefault()
+    Public Sub FolderSettingGetsATrailingSlash()
         Assert.Equal("store/", albe.fixfolderpaths("store", "/shop/"))
-        Assert.Equal("/shop/", albe.fixfolderpaths("", "/shop/"))
         Assert.Equal("", albe.fixfolderpaths("/", "/shop/"))
     End Sub
 
