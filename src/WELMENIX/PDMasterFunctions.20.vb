@@ -52,9 +52,10 @@ Partial Public Class PDMasterFunctions
                             Dim attrid As Integer = SaveData()
                             ' Doubling single quotes keeps a quote inside the field name within
                             ' the string literal.
-                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "' and attributename='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("attributes")), "'", "''") & "'"
+                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "'"
                             Dim ds5 As New DataSet
-                            ' Options are selected by field name and this attribute's name.
+                            ' Options are selected by field name alone, so each of the three
+                            ' attribute blocks copies the same option set.
                             FillDataSet(ds5, optsql, StringTable.GetString(43482))
                             For j As Integer = 0 To ds5.Tables(0).Rows.Count - 1
                                 OpenDataWriter("pdattributeoption")
@@ -78,7 +79,7 @@ Partial Public Class PDMasterFunctions
                             AddData("attributename", ds6.Tables(0).Rows(i).Item("attributetwo"), "other")
                             AddData("fieldname", ds6.Tables(0).Rows(i).Item("fieldname"), False)
                             Dim attrid As Integer = SaveData()
-                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "' and attributename='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("attributetwo")), "'", "''") & "'"
+                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "'"
                             Dim ds5 As New DataSet
                             FillDataSet(ds5, optsql, StringTable.GetString(43482))
                             For j As Integer = 0 To ds5.Tables(0).Rows.Count - 1
@@ -101,7 +102,7 @@ Partial Public Class PDMasterFunctions
                             AddData("attributename", ds6.Tables(0).Rows(i).Item("attributethree"), "other")
                             AddData("fieldname", ds6.Tables(0).Rows(i).Item("fieldname"), False)
                             Dim attrid As Integer = SaveData()
-                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "' and attributename='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("attributethree")), "'", "''") & "'"
+                            Dim optsql As String = "select * from attributeoptions where fieldname='" & Replace(checkNull(ds6.Tables(0).Rows(i).Item("fieldname")), "'", "''") & "'"
                             Dim ds5 As New DataSet
                             FillDataSet(ds5, optsql, StringTable.GetString(43482))
                             For j As Integer = 0 To ds5.Tables(0).Rows.Count - 1
