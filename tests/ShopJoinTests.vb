@@ -28,6 +28,10 @@ Public Class ShopJoinTests
             a.SkipNumberFormat = "1"
             a.setPDshopculture()
             Assert.Equal("en-GB", Threading.Thread.CurrentThread.CurrentCulture.Name)
+            a.numsep1 = "." : a.numdec1 = "," : a.numdec2 = "."
+            a.cursep1 = "." : a.curdec1 = "," : a.curdec2 = "."
+            Assert.Equal("1234.56", a.SaveNum("1.234,56"))
+            Assert.Equal("1234.56", a.savecurr("1.234,56"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = before
         End Try

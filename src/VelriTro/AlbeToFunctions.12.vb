@@ -23,8 +23,8 @@ Partial Public Class AlbeToFunctions
             Return (numout)
         End If
         numtmp = numin & ""
-        numtmp = Replace(numtmp, numdec1, ".")
         numtmp = Replace(numtmp, numsep1, "")
+        numtmp = Replace(numtmp, numdec1, ".")
         ' Setup and XML data keep "." as the decimal mark instead of the shop's output mark.
         If writingpdsetup = 1 Or writingxmldata = 1 Then
             xsep3 = Replace(numtmp, ".", ".")
@@ -59,8 +59,8 @@ Partial Public Class AlbeToFunctions
             Return (numout)
         End If
         numtmp = numin & ""
-        numtmp = Replace(numtmp, curdec1, ".")
         numtmp = Replace(numtmp, cursep1, "")
+        numtmp = Replace(numtmp, curdec1, ".")
         If writingpdsetup = 1 Or writingxmldata = 1 Then
             xsep3 = Replace(numtmp, ".", ".")
         Else
