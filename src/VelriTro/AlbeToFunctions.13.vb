@@ -34,7 +34,7 @@ Partial Public Class AlbeToFunctions
                 mysqlt = StringTable.GetString(84943) & FirstLimitMax & StringTable.GetString(83364) & CategoryId & StringTable.GetString(83463) & IntSlotSix & StringTable.GetString(83574)
             End If
             ' VB array bounds are upper indexes, so each array below has resultCount + 1 slots
-            ' (0..resultCount). The reader must not return more rows than that.
+            ' (0..resultCount). The arrays grow if the reader returns more rows than that.
             Dim resultCount As Long = getScalar(StringTable.GetString(85309))
             Dim linkType(resultCount) As Integer
             Dim linkURL(resultCount), linkTitle(resultCount), menuid, dividname, categoryname, imagename, SQLString(resultCount), productid, mlinkType(resultCount), mlinkURL(resultCount), mlinkTitle(resultCount), mmenuid, mdividname, mimagename(resultCount), mSQLString(resultCount), custommenu_str, strLink As String
@@ -106,6 +106,10 @@ Partial Public Class AlbeToFunctions
                 ' These arrays run in parallel, indexed by row. mlinkURL holds the category name,
                 ' SQLString the image path, mSQLString the product id field and mimagename the
                 ' placement flags. The second pass reads them by these meanings.
+                If loopLinks > resultCount Then
+                    resultCount = loopLinks
+                    ReDim Preserve linkURL(resultCount), linkTitle(resultCount), mlinkURL(resultCount), mlinkTitle(resultCount), SQLString(resultCount), mSQLString(resultCount), mimagename(resultCount)
+                End If
                 linkURL(loopLinks) = strLink
                 linkTitle(loopLinks) = dohtmlencode(mmenuid)
                 mlinkURL(loopLinks) = categoryname
