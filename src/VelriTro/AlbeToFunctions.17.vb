@@ -184,7 +184,7 @@ Partial Public Class AlbeToFunctions
             If getWebConfigSetting("isdemo") = "true" Then
                 possimage = getdemoimage()
             End If
-            If InStr(LCase(possimage), "http://") <> 0 Then
+            If InStr(LCase(possimage), "http://") <> 0 Or InStr(LCase(possimage), "https://") <> 0 Then
                 img = possimage
             Else
                 img = pdimagesurl & possimage
