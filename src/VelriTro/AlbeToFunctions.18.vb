@@ -37,14 +37,13 @@ Partial Public Class AlbeToFunctions
     Public Function payflow_httppost(ByVal surl As String, ByVal sdata As String) As String
         Dim req As System.Net.HttpWebRequest = System.Net.WebRequest.Create(surl)
         req.Method = "POST"
-        ' This is the character count, so sdata must hold only single-byte characters for it to
-        ' match the bytes the StreamWriter sends.
-        req.ContentLength = sdata.Length
+        ' This is the UTF-8 byte count, matching the bytes the StreamWriter sends.
+        req.ContentLength = Encoding.UTF8.GetByteCount(sdata)
         req.ContentType = "text/namevalue"
-        req.Timeout = 30000
+        req.Timeout = 45000
         ' getlongrandseq returns at most 30 characters (8 + 8 + 14), so this Left keeps all of it.
         req.Headers.Add("X-VPS-Request-ID", Left(getlongrandseq, 30))
-        ' The gateway is allowed 45 seconds, while req.Timeout above stops waiting after 30.
+        ' The gateway is allowed 45 seconds, the same as req.Timeout above.
         req.Headers.Add("X-VPS-CLIENT-TIMEOUT", "45")
         Dim objStream = New StreamWriter(req.GetRequestStream())
         objStream.Write(sdata)
@@ -115,7 +114,7 @@ Partial Public Class AlbeToFunctions
         Dim dRN1 As Double
         Dim dRN2 As Double
         Dim dRN3 As Double
-        Dim randy As New Random
+        Dim randy As New Random(Guid.NewGuid().GetHashCode())
         dRN1 = randy.Next(50000000)
         dRN2 = randy.Next(50000000)
         dRN3 = randy.Next(50000000)
