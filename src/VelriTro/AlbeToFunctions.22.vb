@@ -26,7 +26,7 @@ Partial Public Class AlbeToFunctions
             pdRedirect(_baseUrl & StringTable.GetString(70648) & vitemid & StringTable.GetString(108920))
             Return 0
         End If
-        If qty = 0 Then qty = 1
+        If Int(qty) < 1 Then qty = 1
         If qty > 999999 Then
             'limit to 999999 per line
             pdRedirect(_baseUrl & StringTable.GetString(70648) & vitemid & StringTable.GetString(108920))
