@@ -260,7 +260,7 @@ error1:
                         showprice = pdqtydiscountprice
                     End If
 
-                    Dim s1 As String = "select * from [cartorder] where cartid='" & FormatSqlText(cartid) & "' and cartitemid=" & cartitemid
+                    Dim s1 As String = "select * from [cartorder] where cartid='" & FormatSqlText(cartid) & "' and (cartitemid=" & cartitemid & " or discounted=" & cartitemid & ")"
                     Dim ds As New DataSet
                     FillDataSet(ds, s1, "c")
                     Dim pquantityrequired As Integer
