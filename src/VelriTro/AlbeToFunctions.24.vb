@@ -86,6 +86,8 @@ Partial Public Class AlbeToFunctions
                         OpenDataReader(StringTable.GetString(111628) & optionid)
                         If ReadDataItem.read() Then
                             qty2 = ReadDataN(StringTable.GetString(111163))
+                        Else
+                            qty2 = 0
                         End If
                         CloseData()
                     End If
