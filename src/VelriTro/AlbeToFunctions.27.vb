@@ -85,6 +85,8 @@ Partial Public Class AlbeToFunctions
             emailerror = ex.Message & ""
             emailerror = Replace(emailerror, StringTable.GetString(116862), "")
             formaterror &= StringTable.GetString(116977) & emailerror & StringTable.GetString(20878)
+        Finally
+            myMessage.Dispose()
         End Try
         ' Empty on success; otherwise the exception message with one fixed fragment removed.
         Sendemail_withreplyto = emailerror
