@@ -229,7 +229,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
 			' When the second field is present, it is appended after the first one with a
 			' separator.
 			If Not (checkNull(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119974))) = "") Then
-				ds.Tables(0).Rows(cnt1)(StringTable.GetString(119401)) = dohtmlencode(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119401))) & StringTable.GetString(20878) & dohtmlencode(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119974)))
+				ds.Tables(0).Rows(cnt1)(StringTable.GetString(119401)) = checkNull(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119401))) & StringTable.GetString(20878) & dohtmlencode(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119974)))
 			End If
 			'ADDED FOR THE ORDER XML
 			xmlid.Add(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119074)))
