@@ -302,7 +302,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
         Dim sIP As String = checkNull(HttpContext.Current.Request.ServerVariables("REMOTE_ADDR"))
         Dim CurrentPage As String = checkNull(HttpContext.Current.Request.Url.AbsoluteUri)
 
-        If InStr(LCase(shopsslurl), StringTable.GetString(97673)) > 0 And sIP = "127.0.0.1" And InStr(CurrentPage, StringTable.GetString(97673)) = 0 And HttpContext.Current.Request.IsSecureConnection.Equals(False) Then
+        If InStr(LCase(shopsslurl), StringTable.GetString(97673)) > 0 And sIP <> "127.0.0.1" And InStr(CurrentPage, StringTable.GetString(97673)) = 0 And HttpContext.Current.Request.IsSecureConnection.Equals(False) Then
 
             UsingSSL = constno
 
