@@ -270,7 +270,7 @@ Partial Public Class AlbeToFunctions
 
         '	if there is a next link
 
-        If curpage <> rowcount Then
+        If curpage < rowcount Then
             links = links & StringTable.GetString(131817) & fitemid & StringTable.GetString(129041) & curpage + 1 & StringTable.GetString(131706) & dourlencode(sortvalue) & StringTable.GetString(131878)
         End If
 
