@@ -454,7 +454,7 @@ Partial Public Class AlbeToFunctions
                     End If
                     modalgallery &= StringTable.GetString(142983)
                     If imagefile <> "" Then
-                        modalgallery = modalgallery & StringTable.GetString(143046) & pdimagesurl & imagefile & StringTable.GetString(143101) & fullimage & StringTable.GetString(24837) & widthheight & StringTable.GetString(143228) & dohtmlencode(itemdetailds.Tables(0).Rows(0).Item(StringTable.GetString(22694))) & StringTable.GetString(96699)
+                        modalgallery = modalgallery & StringTable.GetString(143046) & If(InStr(LCase(imagefile), StringTable.GetString(107287)) <> 0, imagefile, pdimagesurl & imagefile) & StringTable.GetString(143101) & fullimage & StringTable.GetString(24837) & widthheight & StringTable.GetString(143228) & dohtmlencode(itemdetailds.Tables(0).Rows(0).Item(StringTable.GetString(22694))) & StringTable.GetString(96699)
                     End If
                     For imgidx = 0 To imagecount - 1
                         imgpath = CStr(itemimageds.Tables(0).Rows(imgidx).Item(StringTable.GetString(31207)))
