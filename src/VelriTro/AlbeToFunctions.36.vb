@@ -155,12 +155,12 @@ Partial Public Class AlbeToFunctions
     End Function
 
     Public Function getstates() As DataView
-        Dim str As String = "select statecode, stateDesc from states ORDER BY stateDesc"
+        Dim str As String = "select statecode CODE, stateDesc DESCRIPTION from states ORDER BY stateDesc"
         Dim ds As New DataSet
         FillDataSet(ds, str, "statelist")
         Dim dr As DataRow
         dr = ds.Tables("statelist").NewRow
-        dr("stateDesc") = ""
+        dr("DESCRIPTION") = ""
         ds.Tables("statelist").Rows.Add(dr)
         Return ds.Tables("statelist").DefaultView
     End Function
