@@ -168,9 +168,9 @@ Partial Public Class AlbeToFunctions
             upsinfo = upsinfo & StringTable.GetString(166393)
             upsinfo = upsinfo & StringTable.GetString(166440) & shipusewt & StringTable.GetString(165273)
             upsinfo = upsinfo & StringTable.GetString(166463)
-            ' Concatenating a Double uses the current culture, so the weight's decimal separator
-            ' follows the server's culture settings.
-            upsinfo = upsinfo & StringTable.GetString(166512) & ordertotaloz & StringTable.GetString(166537)
+            ' The weight is written with the invariant culture, so its decimal separator does not
+            ' depend on the server's culture settings.
+            upsinfo = upsinfo & StringTable.GetString(166512) & ordertotaloz.ToString(System.Globalization.CultureInfo.InvariantCulture) & StringTable.GetString(166537)
             upsinfo = upsinfo & StringTable.GetString(166556)
             upsinfo = upsinfo & StringTable.GetString(166595)
             ' The declared-value block is written only when ordertotal is positive, which requires
@@ -178,7 +178,7 @@ Partial Public Class AlbeToFunctions
             If ordertotal > 0 Then
                 upsinfo = upsinfo & StringTable.GetString(166648)
                 upsinfo = upsinfo & StringTable.GetString(166685) & currencyCode & StringTable.GetString(166724)
-                upsinfo = upsinfo & StringTable.GetString(166755) & ordertotal & StringTable.GetString(166796)
+                upsinfo = upsinfo & StringTable.GetString(166755) & ordertotal.ToString(System.Globalization.CultureInfo.InvariantCulture) & StringTable.GetString(166796)
                 upsinfo = upsinfo & StringTable.GetString(166829)
             End If
             upsinfo = upsinfo & StringTable.GetString(166868)
@@ -215,7 +215,7 @@ Partial Public Class AlbeToFunctions
             xmlResult.XmlResolver = Nothing
             ' LoadXml sits outside the Try, so a malformed reply throws to the caller.
             xmlResult.LoadXml(tReply)
-            Dim cNodes As XmlNodeList = xmlResult.SelectNodes("/service")
+            Dim cNodes As XmlNodeList = xmlResult.SelectNodes("//service")
 
             If Not IsDBNull(cNodes) Then
                 For Each lookupnode In cNodes
@@ -251,11 +251,14 @@ Partial Public Class AlbeToFunctions
 
             xmlNodes = xmlResult.GetElementsByTagName("UPSerr")
             Dim mnode As XmlNode
+            Dim errtext As String = ""
             For Each mnode In xmlNodes
-                ' The prefix is added again for every UPSerr node. With errors A and B the result
-                ' is "UPS error return: UPS error return: A" followed by B.
-                upserror = "UPS error return: " & upserror & mnode.InnerText
+                ' The prefix is added once. With errors A and B the result is
+                ' "UPS error return: A; B".
+                If errtext <> "" Then errtext = errtext & "; "
+                errtext = errtext & mnode.InnerText
             Next
+            If errtext <> "" Then upserror = "UPS error return: " & errtext
 
             Return True
 
