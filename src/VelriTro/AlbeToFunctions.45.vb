@@ -80,11 +80,12 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
             If formerror = "" Then
                 Dim mycc As String
                 strOutfile = StringTable.GetString(184339) & strSearchtext
+                Dim strWriter As StreamWriter = Nothing
                 Try
                     ' Passing False overwrites any existing file of the same name. ASCII encoding
                     ' turns every character outside 0-127 into '?', so accented letters and
                     ' symbols in the data are not kept.
-                    Dim strWriter As New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
+                    strWriter = New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
                     Dim mybuffer As New StringBuilder
                     ' The header holds 41 names, and each data row below writes 41 values in the
                     ' same order. Add or move a column in both places. Several names appear twice;
@@ -209,6 +210,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
                     formerror = StringTable.GetString(27733) & ex.Message & StringTable.GetString(27776)
                     strOutfile = ""
                 Finally
+                    If strWriter IsNot Nothing Then strWriter.Close()
                 End Try
             End If
         End If
@@ -218,8 +220,9 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
                 Dim xitemno As String
                 Dim xtitle As String
                 strOutfile = StringTable.GetString(185277) & strSearchtext
+                Dim strWriter As StreamWriter = Nothing
                 Try
-                    Dim strWriter As New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
+                    strWriter = New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
                     Dim mybuffer As New StringBuilder
                     ' Seven header names, matched one to one by the seven values each row writes.
                     mybuffer.Append(StringTable.GetString(184354) & mydelim)
@@ -276,6 +279,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
                     formerror = StringTable.GetString(27733) & ex.Message & StringTable.GetString(27776)
                     strOutfile = ""
                 Finally
+                    If strWriter IsNot Nothing Then strWriter.Close()
                 End Try
             End If
         End If
@@ -292,8 +296,9 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
             strLogName = StringTable.GetString(186133)
             If formerror = "" Then
                 strOutfile = StringTable.GetString(186138) & strSearchtext
+                Dim strWriter As StreamWriter = Nothing
                 Try
-                    Dim strWriter As New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
+                    strWriter = New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
                     Dim mybuffer As New StringBuilder
                     ' TextSlotNine is set before the header and set again at the start of every
                     ' row. Each row's formatexport calls therefore start from the same value.
@@ -464,6 +469,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
                     formerror = StringTable.GetString(27733) & ex.Message & StringTable.GetString(27776)
                     strOutfile = ""
                 Finally
+                    If strWriter IsNot Nothing Then strWriter.Close()
                 End Try
             End If
         End If
@@ -624,8 +630,9 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
             stype = getrequest(StringTable.GetString(189540))
             If formerror = "" Then
                 strOutfile = StringTable.GetString(189551) & strSearchtext
+                Dim strWriter As StreamWriter = Nothing
                 Try
-                    Dim strWriter As New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
+                    strWriter = New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
                     Dim mybuffer As New StringBuilder
                     mybuffer.Append(StringTable.GetString(8928) & mydelim)
                     mybuffer.Append(StringTable.GetString(51945) & mydelim)
@@ -757,6 +764,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
                     formerror = StringTable.GetString(27733) & ex.Message & StringTable.GetString(27776)
                     strOutfile = ""
                 Finally
+                    If strWriter IsNot Nothing Then strWriter.Close()
                 End Try
             End If
         End If
@@ -768,8 +776,9 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
             If formerror = "" Then
                 Dim xurl As String
                 strOutfile = StringTable.GetString(191130) & strSearchtext
+                Dim strWriter As StreamWriter = Nothing
                 Try
-                    Dim strWriter As New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
+                    strWriter = New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
                     Dim mybuffer As New StringBuilder
                     mybuffer.Append(StringTable.GetString(191147))
                     strWriter.WriteLine(mybuffer.ToString)
@@ -893,6 +902,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
                     formerror = StringTable.GetString(27733) & ex.Message & StringTable.GetString(27776)
                     strOutfile = ""
                 Finally
+                    If strWriter IsNot Nothing Then strWriter.Close()
                 End Try
             End If
         End If
