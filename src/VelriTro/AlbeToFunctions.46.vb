@@ -100,6 +100,7 @@ Partial Public Class AlbeToFunctions
         If dfile.Exists Then
 
             Dim iStream As System.IO.Stream = Nothing
+            Dim sentData As Boolean = False
             ' Buffer to read 10K bytes in chunk:
             Dim Buffer(10000) As Byte
             ' Total bytes to read:
@@ -113,7 +114,7 @@ Partial Public Class AlbeToFunctions
                 ' Read the bytes.
 
                 HttpContext.Current.Response.ContentType = StringTable.GetString(192397)
-                HttpContext.Current.Response.AddHeader(StringTable.GetString(192286), StringTable.GetString(192325) + sfilename)
+                HttpContext.Current.Response.AddHeader(StringTable.GetString(192286), StringTable.GetString(192325) & dourlencode(dfile.Name))
                 HttpContext.Current.Response.AddHeader(StringTable.GetString(192368), dfile.Length.ToString)
 
                 While dataToRead > 0
@@ -125,6 +126,7 @@ Partial Public Class AlbeToFunctions
                         HttpContext.Current.Response.OutputStream.Write(Buffer, 0, lengthRead)
                         ' Flush the data to the output.
                         HttpContext.Current.Response.Flush()
+                        sentData = True
                         Buffer = New [Byte](10000) {}
                         dataToRead = dataToRead - lengthRead
                     Else
@@ -133,8 +135,11 @@ Partial Public Class AlbeToFunctions
                     End If
                 End While
             Catch ex As System.Exception
-                ' Trap the error, if any.
-                HttpContext.Current.Response.Write(StringTable.GetString(192646) & ex.Message)
+                ' Trap the error, if any. Once data was sent, the short body signals the failure.
+                If Not sentData Then
+                    HttpContext.Current.Response.ClearHeaders()
+                    HttpContext.Current.Response.Write(StringTable.GetString(192646) & ex.Message)
+                End If
             Finally
                 If Not IsNothing(iStream) Then
                     ' Close the file.
