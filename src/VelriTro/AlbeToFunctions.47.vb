@@ -169,6 +169,8 @@ Partial Public Class AlbeToFunctions
                     anresponse5 = ""
                     anresponse7 = ""
                     success = False
+                Else
+                    success = True
                 End If
             End If
         End If
