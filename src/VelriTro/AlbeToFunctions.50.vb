@@ -118,7 +118,7 @@ Partial Public Class AlbeToFunctions
                 mybody = mybody & "<Br>"
                 If (((Not (IsDBNull(sstack))) And (sstack <> ""))) Then
                     mybody = mybody & "<Center><b><font size=+2 color=red>Error Stack</font></b></Center>"
-                    mybody = mybody & "<Center><b><font color=red> " & sstack & "</font></b></Center>"
+                    mybody = mybody & "<Center><b><font color=red> " & dohtmlencode(sstack) & "</font></b></Center>"
                 End If
                 mybody = mybody & "</font></b></Center>"
             End If
