@@ -13,8 +13,8 @@ Partial Public Class AlbeToFunctions
     Function isdbfieldname(ByVal strin As String) As Boolean
         ' Keywords match anywhere inside the text, so a name like "fromdate" is rejected.
         If (InStr(strin, "-") > 0) Or (Len(strin) > 15) Or (InStr(strin, "'") > 0) Or (InStr(strin, " ") > 0) _
-            Or (InStr(strin, "select") > 0) Or (InStr(strin, "delete") > 0) Or (InStr(strin, "update") > 0) Or (InStr(strin, "drop") > 0) _
-            Or (InStr(strin, "alter") > 0) Or (InStr(strin, "table") > 0) Or (InStr(strin, "from") > 0) Then
+            Or (InStr(strin, "select", CompareMethod.Text) > 0) Or (InStr(strin, "delete", CompareMethod.Text) > 0) Or (InStr(strin, "update", CompareMethod.Text) > 0) Or (InStr(strin, "drop", CompareMethod.Text) > 0) _
+            Or (InStr(strin, "alter", CompareMethod.Text) > 0) Or (InStr(strin, "table", CompareMethod.Text) > 0) Or (InStr(strin, "from", CompareMethod.Text) > 0) Then
             isdbfieldname = False
         Else
             isdbfieldname = True
