@@ -89,7 +89,9 @@ Namespace VelriTro
             operator3 = getrequest(StringTable.GetString(200465))
             perpagetext = getrequest(StringTable.GetString(200480))
             If IsNumeric(perpagetext) Then
-                perpage = Int(perpagetext)
+                If Int(perpagetext) >= 1 Then
+                    perpage = Int(perpagetext)
+                End If
             End If
 
             customsql = ""
@@ -532,7 +534,10 @@ Namespace VelriTro
             If tpage = "" Then
                 currentpage = 1
             Else
-                currentpage = Convert.ToInt32(tpage)
+                currentpage = Convert.ToInt32(Int(Val(tpage)))
+            End If
+            If currentpage < 1 Then
+                currentpage = 1
             End If
             totalcount = getScalar(tcount)
             recordcount = totalcount
@@ -577,7 +582,7 @@ Namespace VelriTro
                         ElseIf InStr(handlefields(headcounter), StringTable.GetString(129782)) Then
                             objDS.Tables(0).Rows(currentdataset)(StringTable.GetString(25848) & headcounter) = linkstart & showdate(objDS.Tables(0).Rows(currentdataset)(handlefields(headcounter))) & linkend
                         ElseIf InStr(handlefields(headcounter), StringTable.GetString(29781)) Then
-                            objDS.Tables(0).Rows(currentdataset)(StringTable.GetString(25848) & headcounter) = linkstart & Left(objDS.Tables(0).Rows(currentdataset)(handlefields(headcounter)), 50) & StringTable.GetString(203602) & linkend
+                            objDS.Tables(0).Rows(currentdataset)(StringTable.GetString(25848) & headcounter) = linkstart & dohtmlencode(Left(checkNull(objDS.Tables(0).Rows(currentdataset)(handlefields(headcounter))), 50)) & StringTable.GetString(203602) & linkend
                         Else
                             objDS.Tables(0).Rows(currentdataset)(StringTable.GetString(25848) & headcounter) = linkstart & dohtmlencode(checkNull(objDS.Tables(0).Rows(currentdataset)(handlefields(headcounter)))) & linkend
                         End If
