@@ -179,7 +179,7 @@ Partial Public Class AlbeToFunctions
                     If dataset1.Tables(0).Columns(X).ColumnName = StringTable.GetString(8928) Then
 
                     ElseIf dataset1.Tables(0).Columns(X).ColumnName = "item_title" Then
-                        AddData(dataset1.Tables(0).Columns(X).ColumnName, "Copy of " & dataset1.Tables(0).Rows(i).Item(StringTable.GetString(8928)), StringTable.GetString(24288))
+                        AddData(dataset1.Tables(0).Columns(X).ColumnName, "Copy of " & dataset1.Tables(0).Rows(i).Item(dataset1.Tables(0).Columns(X).ColumnName), StringTable.GetString(24288))
                     Else
                         If dataset1.Tables(0).Columns.Item(X).DataType.ToString() = "System.String" Then
                             AddData(dataset1.Tables(0).Columns(X).ColumnName, dataset1.Tables(0).Rows(i).Item(dataset1.Tables(0).Columns(X).ColumnName), StringTable.GetString(24288))
