@@ -17,6 +17,8 @@ Namespace VelriTro
 Partial Public Class AlbeToFunctions
     Inherits System.Web.UI.Page
 
+    Private Shared ReadOnly orderNoLock As New Object
+
 
     ' css stylesheet
 
@@ -30,7 +32,7 @@ Partial Public Class AlbeToFunctions
     Public Function checksqlT(ByVal strin)
         Dim i As Integer = 0
 
-        If strin = "" Or IsDBNull(strin) Then
+        If IsDBNull(strin) OrElse strin = "" Then
             checksqlT = Nothing
             Exit Function
         End If
@@ -116,6 +118,7 @@ Partial Public Class AlbeToFunctions
                 Dim n1 As Integer = InStr(nline, "=")
                 Dim slefttext As String = Left(nline, n1)
                 If InStr(soldlang, slefttext) = 0 Then
+                    If Not strText2.EndsWith(vbLf) Then strText2 = strText2 & vbCrLf
                     strText2 = strText2 & nline
                 End If
             Loop
@@ -162,7 +165,7 @@ Partial Public Class AlbeToFunctions
         If IsDBNull(stext) Or stext = "" Then
             fixjavavar = ""
         Else
-            sresult = Replace(strin, "'", "\'")
+            sresult = Replace(Replace(strin, "\", "\\"), "'", "\'")
             fixjavavar = sresult
         End If
     End Function
@@ -173,6 +176,7 @@ Partial Public Class AlbeToFunctions
     ''' writes 42. With no row the result is 0 and 1 is written.
     ''' </summary>
     Public Function getorderno() As Integer
+        SyncLock orderNoLock
 
         OpenDataReader("select ordercounter from addresses")
         Dim ffordercounter As Integer
@@ -193,6 +197,7 @@ Partial Public Class AlbeToFunctions
 
         sqlexecute(sqlstring)
         getorderno = ffordercounter
+        End SyncLock
 
     End Function
 
