@@ -23,7 +23,7 @@ Partial Public Class AlbeToFunctions
         If pdloadfromcache = StringTable.GetString(1408) Then
             theoutput = checkNull(HttpContext.Current.Cache("pdmenugrab"))
         Else
-            Dim thesql As String = "SELECT [id],[subdotmarker],[catname],[catdesc],[columns],[colwidth],[overridetopmenuurl],[menutableft],[pricefromto] FROM pdcategories where pdcat" & CategoryId & " and (pdshow=0) AND (topshow=0) AND (subdotmarker < 4) order by catname" & SortOrder
+            Dim thesql As String = "SELECT [id],[subdotmarker],[catname],[catdesc],[columns],[colwidth],[overridetopmenuurl],[menutableft],[pricefromto],[parentcategory] FROM pdcategories where pdcat" & CategoryId & " and (pdshow=0) AND (topshow=0) AND (subdotmarker < 4) order by catname" & SortOrder
             Dim thesql2 As String
             ' The item query text depends on URL rewriting and, when rewriting is on, on the
             ' database type.
@@ -46,6 +46,10 @@ Partial Public Class AlbeToFunctions
             CssBuilder.Append(StringTable.GetString(226186))
             Dim thecounter As Integer = 0
             Dim m As Integer = 0
+            Dim lasttop As Integer = -1
+            For i = 0 To dscat.Tables(1).Rows.Count - 1
+                If InStr(checkNull(dscat.Tables(1).Rows(i)("catname")), "|") > 0 Then lasttop = i
+            Next i
             For i = 0 To dscat.Tables(1).Rows.Count - 1
                 ' Only rows whose catname contains "|" become top entries. thecounter advances
                 ' only for them, so entry numbers stay consecutive.
@@ -103,7 +107,7 @@ Partial Public Class AlbeToFunctions
                     ' = 1050.
                     Dim newid2 As String = "https://www.shop.example/pics/" & Int(pdm_menucolwidth * pdm_menucols) & StringTable.GetString(226252) & pdm_menutableft & StringTable.GetString(226273)
                     ' The last entry uses different opening markup without a counter index.
-                    If i < dscat.Tables(1).Rows.Count - 1 Then
+                    If i < lasttop Then
                         CssBuilder.Append(StringTable.GetString(226282) & thecounter & StringTable.GetString(226335) & thedynmenu & StringTable.GetString(6448) & dscat.Tables(1).Rows(i)("catname") & StringTable.GetString(6453))
                     Else
                         CssBuilder.Append(StringTable.GetString(226418) & thedynmenu & StringTable.GetString(6448) & dscat.Tables(1).Rows(i)("catname") & StringTable.GetString(6453))
