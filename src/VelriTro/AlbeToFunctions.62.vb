@@ -21,8 +21,8 @@ Partial Public Class AlbeToFunctions
         Next
         If finddot2 = "x" Then
             ' Replace acts on every "submenu{" in the whole builder, not only this level's text.
-            ' The new text still holds "submenu{", so later calls match it again.
-            CssBuilder.Replace("submenu{", "submenu{display:block;}")
+            ' The new text no longer holds "submenu{", so later calls do not match it again.
+            CssBuilder.Replace("submenu{", "submenu {display:block;}")
             CssBuilder.Append("#products.submenu2 {position:relative;display:block;background-color: transparent;left:" & imenuwidth2 & "px;top:1px;}")
             For i = 0 To dscat.Tables(0).Rows.Count - 1
                 If checkNullN(dscat.Tables(0).Rows(i).Item("oi_parentid")) = tempid Then
@@ -61,7 +61,7 @@ Partial Public Class AlbeToFunctions
             End If
         Next
         If finddot2 = "x" Then
-            CssBuilder.Replace("submenu{", "submenu{display:block;}")
+            CssBuilder.Replace("submenu{", "submenu {display:block;}")
             ' Deeper levels move up by imenuwidth2 - 30. For example, 150 gives top:-120px; the
             ' first level uses top:1px.
             CssBuilder.Append("#products.submenu2 {position:relative;display:block;background-color: transparent;left:" & imenuwidth2 & "px;top:-" & (imenuwidth2 - 30) & "px;}")
@@ -93,7 +93,7 @@ Partial Public Class AlbeToFunctions
             End If
         Next
         If finddot = "x" Then
-            CssBuilder.Replace("submenu{", "submenu{display:block;}")
+            CssBuilder.Replace("submenu{", "submenu {display:block;}")
             CssBuilder.Append("#products.submenu2 {position:relative;display:block;background-color: transparent;left:" & imenuwidth2 & "px;top:-" & (imenuwidth2 - 30) & "px;}")
             For i = 0 To dscat.Tables(0).Rows.Count - 1
                 If checkNullN(dscat.Tables(0).Rows(i).Item("oi_parentid")) = tempidb Then
