@@ -82,7 +82,6 @@ Partial Public Class AlbeToFunctions
                     ppexpressurl = StringTable.GetString(232377) & pptoken
                 End If
 
-                ppexpressurl = StringTable.GetString(232377) & pptoken
             ElseIf Environment = StringTable.GetString(172763) Then
                 If thisismobilepage = 1 Then
                     ppexpressurl = StringTable.GetString(232511) & pptoken
