@@ -178,11 +178,12 @@ Partial Public Class AlbeToFunctions
         longmsg = getPayPalNVP(StringTable.GetString(235745), nvpdataPro)
         ' The transaction id is read whatever the outcome, so it may be empty on a failed charge.
         sCctrxid = getPayPalNVP(StringTable.GetString(237465), nvpdataPro)
-        ' Only a reply value equal to this one sets formerror. Every other value, an empty one
-        ' included, is replaced by the value below. This is the same value returned when the
-        ' feature is not ready.
-        If str = StringTable.GetString(233405) Then
+        ' An empty reply value, or this one, sets formerror and is returned as
+        ' this value. Every other value is replaced by the value below. This is the same value
+        ' returned when the feature is not ready.
+        If str = "" OrElse str = StringTable.GetString(233405) Then
             formerror = StringTable.GetString(235770) & shortmsg & StringTable.GetString(24382) & longmsg & StringTable.GetString(24408)
+            str = StringTable.GetString(233405)
         Else
             str = StringTable.GetString(237492)
         End If
