@@ -33,7 +33,7 @@ Partial Public Class AlbeToFunctions
         uspsreq = "<AddressValidateRequest USERID=""YOUR_USPS_USERID"">" _
          & "<Revision />" _
          & "<Address ID=""0"">" _
-         & "<Address1>" & dohtmlencode(faddr1) & "</Address1>" _
+         & "<Address1>" & dohtmlencode(faddr2) & "</Address1>" _
          & "<Address2>" & dohtmlencode(faddr1) & "</Address2>" _
          & "<Address3>" & dohtmlencode(faddr2) & "</Address3>" _
          & "<Address4 />" _
@@ -82,7 +82,7 @@ Partial Public Class AlbeToFunctions
         Next
         ' Exact, case-sensitive compare, so "ca" against a returned "CA" is treated as a mismatch.
         If verstate <> fstate Then
-            uspserror = uspserror & "The state on the address should actually be:<br />Please use the state indicated by USPS, press CANCEL and add an address line two if addressing an apartment or suite."
+            uspserror = uspserror & "The state on the address should actually be: " & dohtmlencode(verstate) & "<br />Please use the state indicated by USPS, press CANCEL and add an address line two if addressing an apartment or suite."
         End If
 
         nodes = xmlDoc.GetElementsByTagName("ReturnText")
