@@ -24,23 +24,30 @@ Partial Public Class AlbeToFunctions
     Public Function taxcloudhttppost(ByVal surl As String, ByVal sdata As String) As String
         Dim oRequest As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(surl), System.Net.HttpWebRequest)
         oRequest.Method = "POST"
-        ' ContentLength is the character count, while StreamWriter writes UTF-8, so the two match
-        ' only when sdata is plain ASCII.
-        oRequest.ContentLength = sdata.Length
+        ' ContentLength is the UTF-8 byte count, matching what StreamWriter writes.
+        oRequest.ContentLength = System.Text.Encoding.UTF8.GetByteCount(sdata)
         oRequest.ContentType = "application/x-www-form-urlencoded"
         oRequest.Timeout = 30000
 
         Dim objStreamWriter As Object = New System.IO.StreamWriter(oRequest.GetRequestStream())
-        objStreamWriter.Write(sdata)
-        objStreamWriter.Close()
+        Try
+            objStreamWriter.Write(sdata)
+        Finally
+            objStreamWriter.Close()
+        End Try
 
         ' GetResponse throws WebException on a non-success status, so error replies are never
         ' returned.
         Dim oResponse As System.Net.HttpWebResponse = CType(oRequest.GetResponse(), Net.HttpWebResponse)
-        Dim objStreamReader As Object = New System.IO.StreamReader(oResponse.GetResponseStream())
-        Dim vals As String = objStreamReader.ReadToEnd()
-        objStreamReader.Close()
-        oResponse.Close()
+        Dim objStreamReader As Object = Nothing
+        Dim vals As String = Nothing
+        Try
+            objStreamReader = New System.IO.StreamReader(oResponse.GetResponseStream())
+            vals = objStreamReader.ReadToEnd()
+        Finally
+            If objStreamReader IsNot Nothing Then objStreamReader.Close()
+            oResponse.Close()
+        End Try
 
         Return vals
 
