@@ -335,12 +335,12 @@ Partial Public Class AlbeToFunctions
 
         'hide the sort by columns if not used...
         If InStr(itembuf, StringTable.GetString(78906)) = 0 Then
-            colwidth1 = 0
             colwidth2 = colwidth2 + colwidth1
+            colwidth1 = 0
         End If
         If InStr(itembuf, StringTable.GetString(107765)) = 0 Then
-            colwidth3 = 0
             colwidth2 = colwidth2 + colwidth3
+            colwidth3 = 0
         End If
         Dim myDataview As DataView = ds.Tables(StringTable.GetString(128158)).DefaultView
         Dim pageindex As Integer = 1
