@@ -108,7 +108,7 @@ Inherits System.Web.UI.Page
         i2 = Right(sdata, Len(sdata) - (i - 1))
         ' The value ends at the first close tag after the open tag.
         i = InStr(i2, closetag)
-        getatag = Left(i2, i - 1)
+        getatag = Left(i2, Math.Max(i - 1, 0))
     End Function
     Function getsystext(ByVal vfield As String) As String
         Dim sXMLDoc As String
