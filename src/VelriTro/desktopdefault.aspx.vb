@@ -58,9 +58,14 @@ Namespace VelriTro
 
             ' Wraps the section's inner XML in one root element, so a section with several
             ' top-level entries still parses as a document. If components/sname does not exist,
-            ' SelectSingleNode returns Nothing and reading InnerXml throws. sname becomes an XPath
+            ' SelectSingleNode returns Nothing and the function returns Nothing. sname becomes an XPath
             ' step, so it must be a valid element name.
-            Dim sdoc As String = "<displaylang>" + adminxmldoc.SelectSingleNode("components/" + sname).InnerXml + "</displaylang>"
+            Dim snode As XmlNode = adminxmldoc.SelectSingleNode("components/" + sname)
+            If snode Is Nothing Then
+                bindLangXmlToEdit = Nothing
+                Exit Function
+            End If
+            Dim sdoc As String = "<displaylang>" + snode.InnerXml + "</displaylang>"
             adminxmlNodes = Nothing
             ' Replaces the whole file with just this section, so the tag search below only finds
             ' entries of sname.
