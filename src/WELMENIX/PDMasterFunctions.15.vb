@@ -208,8 +208,11 @@ Partial Public Class PDMasterFunctions
             ' BinarySearch below only gives correct results on a list sorted with the same default
             ' comparer, so these sorts must come after the creation script loop and before the
             ' comparison loop.
-            sortarray1_2_psv.Sort()
-            sortarray7_psv.Sort()
+            Dim sortkeys() As Object = sortarray1_2_psv.ToArray()
+            Dim sortitems() As Object = sortarray7_psv.ToArray()
+            Array.Sort(sortkeys, sortitems)
+            sortarray1_2_psv = New ArrayList(sortkeys)
+            sortarray7_psv = New ArrayList(sortitems)
             For index = 0 To sortarray1_psv.Count - 1
                 schematable = sortarray1_psv(index)
                 schemafield = sortarray2_psv(index)
@@ -363,9 +366,9 @@ Partial Public Class PDMasterFunctions
                     Writer = New StreamWriter(str_path3 & strfilename, False, System.Text.Encoding.ASCII)
                     Writer.WriteLine(strcheck)
                     Writer.Close()
-                    ' This assignment replaces formerror instead of appending, so earlier messages
-                    ' are dropped when the write succeeds.
-                    formerror = StringTable.GetString(27579)
+                    ' The success message is appended, so earlier messages are kept when the write
+                    ' succeeds.
+                    formerror = formerror & StringTable.GetString(27579)
                 Catch objException As Exception
                     formerror = formerror & StringTable.GetString(27733) & objException.Message & StringTable.GetString(27776)
                 End Try
