@@ -304,21 +304,28 @@ Partial Public Class PDMasterFunctions
         Dim response As HttpWebResponse
         Dim reader As Object
         Dim swriter As Object = New StreamWriter(request.GetRequestStream())
-        swriter.Write(sdata)
-
-        'given request, now write the string...
-        swriter.Close()
+        Try
+            swriter.Write(sdata)
+        Finally
+            'given request, now write the string...
+            swriter.Close()
+        End Try
         ' A non-success HTTP status throws WebException here; activatepdshop turns that into
         ' formerror.
         response = request.GetResponse
-
-        'Get response stream
-        reader = New StreamReader(response.GetResponseStream())
-
-        'Read response stream to end
-        Dim sRet As String = reader.ReadToEnd()
-        reader.Close()
-        response.Close()
+        Dim sRet As String = ""
+        Try
+            'Get response stream
+            reader = New StreamReader(response.GetResponseStream())
+            Try
+                'Read response stream to end
+                sRet = reader.ReadToEnd()
+            Finally
+                reader.Close()
+            End Try
+        Finally
+            response.Close()
+        End Try
 
 
         Return sRet
