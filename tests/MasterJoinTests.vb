@@ -47,6 +47,7 @@ Public Class MasterJoinTests
         master.usetempcryptpass = "yes"
         Assert.NotEqual("abc", master.pdcrypt("abc"))
         Assert.Equal("abc", master.pdcrypt(master.pdcrypt("abc")))
+        Assert.Equal("Zoë 4111", master.DecryptTripleDES(master.EncryptTripleDES("Zoë 4111")))
     End Sub
 
     <Fact>

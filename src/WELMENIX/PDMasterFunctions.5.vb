@@ -127,7 +127,7 @@ Partial Public Class PDMasterFunctions
 		DES.Mode = CipherMode.ECB
 		DES.Padding = PaddingMode.PKCS7
 		Dim DESEncrypter As ICryptoTransform = DES.CreateEncryptor
-		Dim Buffer As Byte() = ASCIIEncoding.ASCII.GetBytes(Plaintext)
+		Dim Buffer As Byte() = Encoding.UTF8.GetBytes(Plaintext)
 		Dim EncryptedValue As String = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 
 		myreturn = EncryptedValue
@@ -156,7 +156,7 @@ Partial Public Class PDMasterFunctions
 			myreturn = ""
 			Return myreturn
 		End Try
-		decryptedValue = ASCIIEncoding.ASCII.GetString(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+		decryptedValue = Encoding.UTF8.GetString(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
 		myreturn = decryptedValue
 
 		Return myreturn
@@ -182,7 +182,7 @@ Partial Public Class PDMasterFunctions
 		captchahash_EncryptedValue = md5hash("!" + mytemppass + strin)
 	End Function
 	Public Sub browserNoCache()
-		HttpContext.Current.Response.Expires = 60
+		HttpContext.Current.Response.Expires = -1
 		HttpContext.Current.Response.AddHeader("Pragma", "no-cache")
 		HttpContext.Current.Response.AddHeader("cache-control", "no-cache,no-store,must-revalidate")
 		HttpContext.Current.Response.CacheControl = "no-cache"
