@@ -163,6 +163,7 @@ Partial Public Class PDMasterFunctions
         Else
             SaveData_ODBC = 0
         End If
+        dbcommand.Dispose()
     End Function
     Public Function SaveData_OLEDB(ByVal stask As String, ByVal ssql As String) As String
         Dim dbcommand As OleDbCommand
@@ -258,8 +259,11 @@ Partial Public Class PDMasterFunctions
         Dim dbcommand As OdbcCommand
         Dim result As Integer
         dbcommand = New OdbcCommand(strin, dbconn)
-        result = dbcommand.ExecuteNonQuery()
-        dbcommand.Dispose()
+        Try
+            result = dbcommand.ExecuteNonQuery()
+        Finally
+            dbcommand.Dispose()
+        End Try
     End Sub
     Sub sqlexecutenotry_OLEDB(ByVal strin As String)
         Dim dbcommand As OleDbCommand
