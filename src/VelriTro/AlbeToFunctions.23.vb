@@ -279,6 +279,8 @@ error1:
                             OpenDataReader("select quantityrequired from [itemextra] where id=" & pquantityrequired)
                             If ReadDataItem.Read Then
                                 id3 = ReadDataN("quantityrequired")
+                            Else
+                                id3 = 0
                             End If
                             CloseData()
                         End If
