@@ -237,6 +237,8 @@ Partial Public Class AlbeToFunctions
             error2 = Replace(error2, ":25:", "")
 
             formaterror &= "<br>" & error2 & "<br>"
+        Finally
+            OLmsg.Dispose()
         End Try
         Return error2
 
