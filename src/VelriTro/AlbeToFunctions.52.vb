@@ -665,7 +665,7 @@ Namespace VelriTro
                     paginglinktext = paginglinktext & StringTable.GetString(203679) & numberofpages & querystring & StringTable.GetString(131706) & dourlencode(sortorder) & StringTable.GetString(6448) & numberofpages & StringTable.GetString(85766)
                 End If
             End If
-            If currentpage <> numberofpages Then
+            If currentpage < numberofpages Then
                 paginglinktext = paginglinktext & StringTable.GetString(203818) & (currentpage + 1) & querystring & StringTable.GetString(131706) & dourlencode(sortorder) & StringTable.GetString(203863)
             End If
             paginglinks = paginglinktext
