@@ -25,7 +25,7 @@ Partial Public Class PDMasterFunctions
         Dim myWebRequest As HttpWebRequest = DirectCast(WebRequest.Create(surl), HttpWebRequest)
 
         myWebRequest.Method = "POST"
-        myWebRequest.ContentLength = sdata.Length
+        myWebRequest.ContentLength = System.Text.Encoding.UTF8.GetByteCount(sdata)
         myWebRequest.ContentType = "text/namevalue"
         myWebRequest.Timeout = 30000
 
