@@ -64,7 +64,7 @@ Partial Public Class AlbeToFunctions
         ord2 = ReadData("ord2")
         ord3 = ReadData("ord3")
         ord4 = ReadData("importlogcode")
-        ApiSubject = ReadData("pdsslurl")
+        _secureBaseUrl = ReadData("pdsslurl")
         _baseUrl = ReadData("url")
         pdsslurl = ReadData("pdsslurl")
         pdurl = ReadData("url")

@@ -262,7 +262,7 @@ Partial Public Class AlbeToFunctions
             End If
             If btnbuy = StringTable.GetString(491) Then
                 If fcatid = StringTable.GetString(121262) Then
-                    ds.Tables(0).Rows(i)(StringTable.GetString(107096)) = getButton(StringTable.GetString(107650), "", (ApiSubject & StringTable.GetString(128598) & ds.Tables(0).Rows(i)(StringTable.GetString(128394)) & StringTable.GetString(128679) & ds.Tables(0).Rows(i)(StringTable.GetString(128368))), "")
+                    ds.Tables(0).Rows(i)(StringTable.GetString(107096)) = getButton(StringTable.GetString(107650), "", (_secureBaseUrl & StringTable.GetString(128598) & ds.Tables(0).Rows(i)(StringTable.GetString(128394)) & StringTable.GetString(128679) & ds.Tables(0).Rows(i)(StringTable.GetString(128368))), "")
                 Else
                     ds.Tables(0).Rows(i)(StringTable.GetString(107096)) = getButton(StringTable.GetString(107650), "", (StringTable.GetString(107663) & ds.Tables(0).Rows(i)(StringTable.GetString(128368)) & StringTable.GetString(107704) & ds.Tables(0).Rows(i)(StringTable.GetString(31341)) & StringTable.GetString(107711)), "")
                 End If
@@ -278,7 +278,7 @@ Partial Public Class AlbeToFunctions
                 ds.Tables(0).Rows(i)(StringTable.GetString(107136)) = getButton(StringTable.GetString(119603), "", (itemurl & StringTable.GetString(119693) & ds.Tables(0).Rows(i)(StringTable.GetString(128379)) & StringTable.GetString(109790) & ds.Tables(0).Rows(i)(StringTable.GetString(128394)) & StringTable.GetString(128696) & idlist), "")
                 ds.Tables(0).Rows(i)(StringTable.GetString(107157)) = getButton(StringTable.GetString(119702), "", (_baseUrl & StringTable.GetString(128735) & ds.Tables(0).Rows(i)(StringTable.GetString(128394))), "")
                 If btnbuy = StringTable.GetString(491) Then
-                    ds.Tables(0).Rows(i)(StringTable.GetString(107096)) = getButton(StringTable.GetString(128802), "", (ApiSubject & StringTable.GetString(128817) & ds.Tables(0).Rows(i)(StringTable.GetString(128368)) & StringTable.GetString(128896) & ds.Tables(0).Rows(i)(StringTable.GetString(128394))), "")
+                    ds.Tables(0).Rows(i)(StringTable.GetString(107096)) = getButton(StringTable.GetString(128802), "", (_secureBaseUrl & StringTable.GetString(128817) & ds.Tables(0).Rows(i)(StringTable.GetString(128368)) & StringTable.GetString(128896) & ds.Tables(0).Rows(i)(StringTable.GetString(128394))), "")
                 End If
                 ds.Tables(0).Rows(i)(StringTable.GetString(107115)) = ""
             End If

@@ -59,7 +59,7 @@ Partial Public Class AlbeToFunctions
                     ElseIf checkNullN(dscat.Tables(1).Rows(i)("subdotmarker")) = 2 Then
                         thedynmenu = _baseUrl & StringTable.GetString(60278)
                     ElseIf checkNullN(dscat.Tables(1).Rows(i)("subdotmarker")) = 3 Then
-                        thedynmenu = ApiSubject & StringTable.GetString(85368)
+                        thedynmenu = _secureBaseUrl & StringTable.GetString(85368)
                     ElseIf checkNullN(dscat.Tables(1).Rows(i)("subdotmarker")) = 4 Then
                         thedynmenu = _baseUrl & StringTable.GetString(66919)
                     ElseIf checkNullN(dscat.Tables(1).Rows(i)("subdotmarker")) = 5 Then
@@ -86,7 +86,7 @@ Partial Public Class AlbeToFunctions
                         ' Type 9 uses the stored URL exactly as given, with no base prefix.
                         thedynmenu = dscat.Tables(1).Rows(i)("overridetopmenuurl")
                     ElseIf checkNullN(dscat.Tables(1).Rows(i)("subdotmarker")) = 10 Then
-                        thedynmenu = ApiSubject & "&p=custom.htm"
+                        thedynmenu = _secureBaseUrl & "&p=custom.htm"
                     ElseIf checkNullN(dscat.Tables(1).Rows(i)("subdotmarker")) = 11 Then
                         thedynmenu = _baseUrl & "giftreg.htm"
                     Else

@@ -115,7 +115,7 @@ Partial Public Class AlbeToFunctions
                         Case 2
                             holder = _baseUrl & StringTable.GetString(60278)
                         Case 3
-                            holder = ApiSubject & StringTable.GetString(85368)
+                            holder = _secureBaseUrl & StringTable.GetString(85368)
                         Case 4
                             holder = _baseUrl & StringTable.GetString(66919)
                         Case 5
@@ -141,7 +141,7 @@ Partial Public Class AlbeToFunctions
                         Case 9
                             holder = dscat.Tables(1).Rows(k)(StringTable.GetString(85552))
                         Case 10
-                            holder = ApiSubject & StringTable.GetString(85569)
+                            holder = _secureBaseUrl & StringTable.GetString(85569)
                         Case 11
                             holder = _baseUrl & StringTable.GetString(85596)
                         Case Else

@@ -127,9 +127,9 @@ Partial Public Class AlbeToFunctions
             ' "window" opens a popup sized ordwinw by ordwinh. Any other value redirects with
             ' noeditor=1.
             If popuptype = "window" Then
-                corders.Tables(0).Rows(i)("cbuttons") = getButton("ViewOrder", "", "popit('vieworder.aspx?zkey=" & ApiSubject & "&zorderid=" & corders.Tables(0).Rows(i)("zorderid") & StringTable.GetString(134299) & getOrderKey(corders.Tables(0).Rows(i)("zorderid")) & StringTable.GetString(24335) & ordwinw & StringTable.GetString(24330) & ordwinh & StringTable.GetString(134310), "")
+                corders.Tables(0).Rows(i)("cbuttons") = getButton("ViewOrder", "", "popit('vieworder.aspx?zkey=" & _secureBaseUrl & "&zorderid=" & corders.Tables(0).Rows(i)("zorderid") & StringTable.GetString(134299) & getOrderKey(corders.Tables(0).Rows(i)("zorderid")) & StringTable.GetString(24335) & ordwinw & StringTable.GetString(24330) & ordwinh & StringTable.GetString(134310), "")
             Else
-                corders.Tables(0).Rows(i)("cbuttons") = getButton("ViewOrder", "", "redir('vieworder.aspx?noeditor=1&zkey=" & ApiSubject & "&zorderid=" & corders.Tables(0).Rows(i)("zorderid") & StringTable.GetString(134299) & getOrderKey(corders.Tables(0).Rows(i)("zorderid")) & StringTable.GetString(134398) & ordwinw & StringTable.GetString(107704) & ordwinh & StringTable.GetString(134407), "")
+                corders.Tables(0).Rows(i)("cbuttons") = getButton("ViewOrder", "", "redir('vieworder.aspx?noeditor=1&zkey=" & _secureBaseUrl & "&zorderid=" & corders.Tables(0).Rows(i)("zorderid") & StringTable.GetString(134299) & getOrderKey(corders.Tables(0).Rows(i)("zorderid")) & StringTable.GetString(134398) & ordwinw & StringTable.GetString(107704) & ordwinh & StringTable.GetString(134407), "")
             End If
 
         Next i

@@ -552,13 +552,13 @@ Partial Public Class AlbeToFunctions
 
         If urlen = StringTable.GetString(2096) Or urlen = "" Then
             _baseUrl = pdurl & pdshopfolder
-            ApiSubject = pdurl & pdshopfolder
+            _secureBaseUrl = pdurl & pdshopfolder
             pdimagesurl = pdurl & pdimagesfolder
             pdimgurl = pdurl & pdshopfolder & StringTable.GetString(2101)
             shopurlsame = StringTable.GetString(491)
         Else
             _baseUrl = pdurl & pdshopfolder
-            ApiSubject = pdsslurl & pdshopfolder
+            _secureBaseUrl = pdsslurl & pdshopfolder
             If pdsecurepage = 1 Then
                 pdimagesurl = pdsslurl & pdimagesfolder
                 pdimgurl = pdsslurl & pdshopfolder & StringTable.GetString(2101)
@@ -568,7 +568,7 @@ Partial Public Class AlbeToFunctions
             End If
             'If the shop url and shop ssl url is the same, remove 'HTTP or HTTPS from string to compare
             Dim url1a As String = Replace(_baseUrl, StringTable.GetString(2110), "")
-            Dim url2a As String = Replace(ApiSubject, StringTable.GetString(2125), "")
+            Dim url2a As String = Replace(_secureBaseUrl, StringTable.GetString(2125), "")
             url2a = Replace(url2a, StringTable.GetString(2110), "")
             If url1a = url2a Then
                 shopurlsame = StringTable.GetString(491)
@@ -585,7 +585,7 @@ Partial Public Class AlbeToFunctions
 
         url = pdurl
         shopurl = _baseUrl
-        shopsslurl = ApiSubject
+        shopsslurl = _secureBaseUrl
         imagesurl = pdimagesurl
         setpdshopedition()
 
@@ -637,13 +637,13 @@ Partial Public Class AlbeToFunctions
                 checkoutbuttons_html += getButton(StringTable.GetString(60305), "", _baseUrl & StringTable.GetString(60320), "")
             End If
             If getcookie(StringTable.GetString(60343)) = "" Then
-                checkoutbuttons_html += getButton(StringTable.GetString(60352), "", ApiSubject & StringTable.GetString(9225), "")
-                checkoutbuttons_html += getButton(StringTable.GetString(60365), "", ApiSubject & StringTable.GetString(60378), "")
+                checkoutbuttons_html += getButton(StringTable.GetString(60352), "", _secureBaseUrl & StringTable.GetString(9225), "")
+                checkoutbuttons_html += getButton(StringTable.GetString(60365), "", _secureBaseUrl & StringTable.GetString(60378), "")
             Else
-                checkoutbuttons_html += getButton(StringTable.GetString(60411), "", ApiSubject & StringTable.GetString(60424), "")
-                checkoutbuttons_html += getButton(StringTable.GetString(60365), "", ApiSubject & StringTable.GetString(60378), "")
+                checkoutbuttons_html += getButton(StringTable.GetString(60411), "", _secureBaseUrl & StringTable.GetString(60424), "")
+                checkoutbuttons_html += getButton(StringTable.GetString(60365), "", _secureBaseUrl & StringTable.GetString(60378), "")
             End If
-            checkoutbuttons_html += getButton(StringTable.GetString(60473), "", ApiSubject & StringTable.GetString(60486), "")
+            checkoutbuttons_html += getButton(StringTable.GetString(60473), "", _secureBaseUrl & StringTable.GetString(60486), "")
             If wishen = 1 Then
                 checkoutbuttons_html += getButton(StringTable.GetString(60513), "", _baseUrl & StringTable.GetString(60528), "")
             End If
@@ -742,19 +742,19 @@ Partial Public Class AlbeToFunctions
             End If
             If minicarten = StringTable.GetString(486) And IsNumeric(getcookie(StringTable.GetString(63439))) And IsNumeric(getcookie(StringTable.GetString(63446))) Then
                 minicart_html = geterrtext(StringTable.GetString(63453))
-                minicart_html = Replace(minicart_html, StringTable.GetString(63464), StringTable.GetString(63479) & ApiSubject & StringTable.GetString(63498) & getcookie(StringTable.GetString(63439)) & StringTable.GetString(63308))
-                minicart_html = Replace(minicart_html, StringTable.GetString(63529), StringTable.GetString(63479) & ApiSubject & StringTable.GetString(63498) & showcurr(getcookie(StringTable.GetString(63446))) & StringTable.GetString(63308))
+                minicart_html = Replace(minicart_html, StringTable.GetString(63464), StringTable.GetString(63479) & _secureBaseUrl & StringTable.GetString(63498) & getcookie(StringTable.GetString(63439)) & StringTable.GetString(63308))
+                minicart_html = Replace(minicart_html, StringTable.GetString(63529), StringTable.GetString(63479) & _secureBaseUrl & StringTable.GetString(63498) & showcurr(getcookie(StringTable.GetString(63446))) & StringTable.GetString(63308))
             Else
                 minicart_html = StringTable.GetString(51344)
             End If
             If minicarten = StringTable.GetString(486) And demomode = StringTable.GetString(491) Then
                 minicart_html = geterrtext(StringTable.GetString(63453))
                 If IsNumeric(getcookie(StringTable.GetString(63439))) And IsNumeric(getcookie(StringTable.GetString(63446))) Then
-                    minicart_html = Replace(minicart_html, StringTable.GetString(63464), StringTable.GetString(63479) & ApiSubject & StringTable.GetString(63498) & getcookie(StringTable.GetString(63439)) & StringTable.GetString(63308))
-                    minicart_html = Replace(minicart_html, StringTable.GetString(63529), StringTable.GetString(63479) & ApiSubject & StringTable.GetString(63498) & showcurr(getcookie(StringTable.GetString(63446))) & StringTable.GetString(63308))
+                    minicart_html = Replace(minicart_html, StringTable.GetString(63464), StringTable.GetString(63479) & _secureBaseUrl & StringTable.GetString(63498) & getcookie(StringTable.GetString(63439)) & StringTable.GetString(63308))
+                    minicart_html = Replace(minicart_html, StringTable.GetString(63529), StringTable.GetString(63479) & _secureBaseUrl & StringTable.GetString(63498) & showcurr(getcookie(StringTable.GetString(63446))) & StringTable.GetString(63308))
                 Else
-                    minicart_html = Replace(minicart_html, StringTable.GetString(63464), StringTable.GetString(63479) & ApiSubject & StringTable.GetString(63548))
-                    minicart_html = Replace(minicart_html, StringTable.GetString(63529), StringTable.GetString(63479) & ApiSubject & StringTable.GetString(63498) & showcurr(0) & StringTable.GetString(63308))
+                    minicart_html = Replace(minicart_html, StringTable.GetString(63464), StringTable.GetString(63479) & _secureBaseUrl & StringTable.GetString(63548))
+                    minicart_html = Replace(minicart_html, StringTable.GetString(63529), StringTable.GetString(63479) & _secureBaseUrl & StringTable.GetString(63498) & showcurr(0) & StringTable.GetString(63308))
                 End If
             End If
             If galleryon = StringTable.GetString(486) And Not thisismobilepage = 1 And (InStr(LCase(pagenamebefore), StringTable.GetString(9267)) > 0 Or InStr(LCase(pagenamebefore), StringTable.GetString(63589)) > 0) Then
@@ -818,8 +818,8 @@ Partial Public Class AlbeToFunctions
             If thisismobilepage = 1 Then
                 moblinks_html = ""
                 moblinks_html += getButton(StringTable.GetString(65853), "", _baseUrl & StringTable.GetString(65868), "")
-                moblinks_html += getButton(StringTable.GetString(60473), "", ApiSubject & StringTable.GetString(60486), "")
-                moblinks_html += getButton(StringTable.GetString(60365), "", ApiSubject & StringTable.GetString(60378), "")
+                moblinks_html += getButton(StringTable.GetString(60473), "", _secureBaseUrl & StringTable.GetString(60486), "")
+                moblinks_html += getButton(StringTable.GetString(60365), "", _secureBaseUrl & StringTable.GetString(60378), "")
                 If mobbanner1_html = "" Then mobbanner1_html = pagetitle & StringTable.GetString(65893)
                 If mobilefs = StringTable.GetString(486) Then
                     mobbanner2_html = mobbanner2_html & StringTable.GetString(65912) & getButton(StringTable.GetString(65985), "", _baseUrl & StringTable.GetString(66000), "") & StringTable.GetString(5944)

@@ -50,7 +50,7 @@ Partial Public Class AlbeToFunctions
                 ElseIf linkTypeCode = "2" Then
                     strLink = _baseUrl & StringTable.GetString(60278)
                 ElseIf linkTypeCode = "3" Then
-                    strLink = ApiSubject & StringTable.GetString(85368)
+                    strLink = _secureBaseUrl & StringTable.GetString(85368)
                 ElseIf linkTypeCode = "4" Then
                     strLink = _baseUrl & StringTable.GetString(66919)
                 ElseIf linkTypeCode = "5" Then 'category
@@ -77,7 +77,7 @@ Partial Public Class AlbeToFunctions
                     ' Type 9 uses the stored address as-is, with no base URL in front.
                     strLink = ReadData(StringTable.GetString(85552))
                 ElseIf linkTypeCode = "10" Then
-                    strLink = ApiSubject & StringTable.GetString(85569)
+                    strLink = _secureBaseUrl & StringTable.GetString(85569)
                 ElseIf linkTypeCode = "11" Then
                     strLink = _baseUrl & StringTable.GetString(85596)
                 Else

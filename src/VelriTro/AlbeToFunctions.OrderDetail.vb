@@ -185,7 +185,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
 			' stays empty otherwise.
 			If checkNullN(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119575))) > 0 Then
 				ds.Tables(0).Rows(cnt1)(StringTable.GetString(85433)) = getsystext(StringTable.GetString(119590))
-				ds.Tables(0).Rows(cnt1)(StringTable.GetString(107136)) = getButton(StringTable.GetString(119603), "", ApiSubject & StringTable.GetString(119618) & ds.Tables(0).Rows(cnt1)(StringTable.GetString(119575)) & StringTable.GetString(119661), "")
+				ds.Tables(0).Rows(cnt1)(StringTable.GetString(107136)) = getButton(StringTable.GetString(119603), "", _secureBaseUrl & StringTable.GetString(119618) & ds.Tables(0).Rows(cnt1)(StringTable.GetString(119575)) & StringTable.GetString(119661), "")
 			Else
 				ds.Tables(0).Rows(cnt1)(StringTable.GetString(85433)) = dohtmlencode(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119497))) & StringTable.GetString(119682)
 				If opcnt = StringTable.GetString(1408) Then
@@ -200,7 +200,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
 					ds.Tables(0).Rows(cnt1)(StringTable.GetString(107136)) = getButton(StringTable.GetString(119603), "", itemurl & StringTable.GetString(119693) & ds.Tables(0).Rows(cnt1)(StringTable.GetString(119473)) & StringTable.GetString(109790) & ds.Tables(0).Rows(cnt1)(StringTable.GetString(66969)) & StringTable.GetString(109815) & cartid, "")
 				End If
 			End If
-			ds.Tables(0).Rows(cnt1)(StringTable.GetString(107157)) = getButton(StringTable.GetString(119702), "", ApiSubject & StringTable.GetString(119717) & ds.Tables(0).Rows(cnt1)(StringTable.GetString(66969)), "")
+			ds.Tables(0).Rows(cnt1)(StringTable.GetString(107157)) = getButton(StringTable.GetString(119702), "", _secureBaseUrl & StringTable.GetString(119717) & ds.Tables(0).Rows(cnt1)(StringTable.GetString(66969)), "")
 			ds.Tables(0).Rows(cnt1)(StringTable.GetString(119131)) = getButton(StringTable.GetString(119782), "", "", StringTable.GetString(119795))
 			' Extended price without options, while the total column below includes them.
 			ds.Tables(0).Rows(cnt1)(StringTable.GetString(119198)) = showcurr(ds.Tables(0).Rows(cnt1)(StringTable.GetString(119562)) * ds.Tables(0).Rows(cnt1)(StringTable.GetString(119473)))

@@ -144,8 +144,8 @@ Partial Public Class AlbeToFunctions
         sb1.Append(StringTable.GetString(233510))
 
         sb1.Append(StringTable.GetString(233537) & dourlencode(StringTable.GetString(233554)))
-        sb1.Append(StringTable.GetString(233591) & dourlencode(ApiSubject & StringTable.GetString(233614)))
-        sb1.Append(StringTable.GetString(233655) & dourlencode(ApiSubject & StringTable.GetString(60486)))
+        sb1.Append(StringTable.GetString(233591) & dourlencode(_secureBaseUrl & StringTable.GetString(233614)))
+        sb1.Append(StringTable.GetString(233655) & dourlencode(_secureBaseUrl & StringTable.GetString(60486)))
         sb1.Append(StringTable.GetString(233678) & dourlencode(StringTable.GetString(9299)))
 
         ' The shipping fields and the order number are sent only when a ship-to name is set.

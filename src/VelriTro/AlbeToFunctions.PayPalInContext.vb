@@ -51,8 +51,8 @@ Partial Public Class AlbeToFunctions
 
         nvpstr.Append(StringTable.GetString(233537) & dourlencode(StringTable.GetString(233554)))
 
-        nvpstr.Append(StringTable.GetString(233591) & dourlencode(ApiSubject & StringTable.GetString(233614)))
-        nvpstr.Append(StringTable.GetString(233655) & dourlencode(ApiSubject & StringTable.GetString(60486)))
+        nvpstr.Append(StringTable.GetString(233591) & dourlencode(_secureBaseUrl & StringTable.GetString(233614)))
+        nvpstr.Append(StringTable.GetString(233655) & dourlencode(_secureBaseUrl & StringTable.GetString(60486)))
 
         nvpstr.Append(StringTable.GetString(233678) & dourlencode(StringTable.GetString(9299)))
 

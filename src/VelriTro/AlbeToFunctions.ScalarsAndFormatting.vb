@@ -85,12 +85,12 @@ Partial Public Class AlbeToFunctions
     End Function
 
     ''' <summary>
-    ''' shopflow 2 sends visitors who are not signed in to ApiSubject with "?cp5=". shopflow 3
+    ''' shopflow 2 sends visitors who are not signed in to _secureBaseUrl with "?cp5=". shopflow 3
     ''' closes the shop.
     ''' </summary>
     Public Sub VerifyShopAccess()
         If shopflow = 2 Then
-            If isSignedIn() = "no" Then pdRedirect(ApiSubject & "?cp5=")
+            If isSignedIn() = "no" Then pdRedirect(_secureBaseUrl & "?cp5=")
         End If
         If shopflow = 3 Then
             OpenSetupDataReader("datemask1", "datemask2")
@@ -114,7 +114,7 @@ Partial Public Class AlbeToFunctions
         Dim oString As New Text.StringBuilder
         Dim rtnstring As String
         oString.Append("<form name=""quickadd"" method=""post"">")
-        oString.Append("<input type=""hidden"" name=""onl4"" value=""" & ApiSubject & """ />")
+        oString.Append("<input type=""hidden"" name=""onl4"" value=""" & _secureBaseUrl & """ />")
         oString.Append("<input type=""hidden"" name=""onr2"" value="""" />")
         oString.Append("")
         oString.Append("")

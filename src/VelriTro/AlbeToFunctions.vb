@@ -66,7 +66,7 @@ Partial Public Class AlbeToFunctions
     ''' it.
     ''' </summary>
     Dim _baseUrl As String
-    Dim ApiSubject As String
+    Dim _secureBaseUrl As String
     Dim TextSlotThree As String
     Dim TextSlotFour As String
     Dim TextSlotFive As String
