@@ -300,9 +300,9 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
                 Try
                     strWriter = New StreamWriter(xoutpath & strOutfile, False, System.Text.Encoding.ASCII)
                     Dim mybuffer As New StringBuilder
-                    ' TextSlotNine is set before the header and set again at the start of every
+                    ' exportrowstart is set before the header and set again at the start of every
                     ' row. Each row's formatexport calls therefore start from the same value.
-                    TextSlotNine = StringTable.GetString(1408)
+                    exportrowstart = StringTable.GetString(1408)
                     ' 56 header fields. Each row writes 56 values in the same order, including the
                     ' empty placeholders. An empty field must stay in place to keep the later
                     ' columns aligned.
@@ -381,7 +381,7 @@ Partial Public Class AlbeToFunctions : Inherits System.Web.UI.Page
                         ' from it. It runs once per result row, so when several rows point to the
                         ' same order, that order's fields repeat on each of those lines.
                         getOrderVariables("", checkNullN(mycoupons.Tables(0).Rows(counter)(StringTable.GetString(189116))), "")
-                        TextSlotNine = StringTable.GetString(1408)
+                        exportrowstart = StringTable.GetString(1408)
                         mybuffer.Append(formatexport(iOrderno))
                         ' Left keeps at most 25 characters and leaves shorter values unchanged.
                         ' The other Left calls apply their own limits in the same way: 15, 75 and

@@ -19,8 +19,8 @@ Partial Public Class AlbeToFunctions
         End If
 
         ' Only a call seeing this value skips the prefix, then changes it so later calls get one.
-        If (TextSlotNine = StringTable.GetString(1408)) Then
-            TextSlotNine = StringTable.GetString(2182)
+        If (exportrowstart = StringTable.GetString(1408)) Then
+            exportrowstart = StringTable.GetString(2182)
         Else
             thestr = StringTable.GetString(24834) & thestr
         End If

@@ -627,7 +627,7 @@ Partial Public Class AlbeToFunctions
     ''' <summary>
     ''' Private Dim fields, visible only inside this class. Each starts as Nothing.
     ''' </summary>
-    Dim TextSlotNine As String
+    Dim exportrowstart As String
     Dim _apiUser As String
     Dim ApiPassword As String
     Dim Environment As String
