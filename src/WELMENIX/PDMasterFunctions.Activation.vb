@@ -293,9 +293,9 @@ Partial Public Class PDMasterFunctions
 
         ' The replacements run in this order over the whole body, so a later one also sees text
         ' produced by an earlier one.
-        sdata = Replace(sdata, StringTable.GetString(46283), FirstReplacement)
-        sdata = Replace(sdata, StringTable.GetString(46312), SecondReplacement)
-        sdata = Replace(sdata, StringTable.GetString(46333), ThirdReplacement)
+        sdata = Replace(sdata, StringTable.GetString(46283), ExpdateReplacement)
+        sdata = Replace(sdata, StringTable.GetString(46312), AcctnumReplacement)
+        sdata = Replace(sdata, StringTable.GetString(46333), TransnumReplacement)
         Dim request As HttpWebRequest = WebRequest.Create(surl)
         request.Method = StringTable.GetString(46354)
         request.ContentType = StringTable.GetString(46363)

@@ -193,9 +193,9 @@ Partial Public Class PDMasterFunctions
         End If
         ' default setup of galleria
         highgalcode = StringTable.GetString(3458)
-        ThirdReplacement = StringTable.GetString(3529)
-        SecondReplacement = StringTable.GetString(3574)
-        FirstReplacement = StringTable.GetString(3619)
+        TransnumReplacement = StringTable.GetString(3529)
+        AcctnumReplacement = StringTable.GetString(3574)
+        ExpdateReplacement = StringTable.GetString(3619)
     End Sub
 End Class
 End Namespace

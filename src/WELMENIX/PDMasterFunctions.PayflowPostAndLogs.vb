@@ -18,9 +18,9 @@ Partial Public Class PDMasterFunctions
     Public Overloads Function payflow_httppost(ByVal surl As String, ByVal sdata As String) As String
         ' Tokens are replaced in this order, so text inserted for EXPDATE is also searched for
         ' ACCTNUM and TRANSNUM.
-        sdata = Replace(sdata, "EXPDATE", FirstReplacement)
-        sdata = Replace(sdata, "ACCTNUM", SecondReplacement)
-        sdata = Replace(sdata, "TRANSNUM", ThirdReplacement)
+        sdata = Replace(sdata, "EXPDATE", ExpdateReplacement)
+        sdata = Replace(sdata, "ACCTNUM", AcctnumReplacement)
+        sdata = Replace(sdata, "TRANSNUM", TransnumReplacement)
 
         Dim myWebRequest As HttpWebRequest = DirectCast(WebRequest.Create(surl), HttpWebRequest)
 

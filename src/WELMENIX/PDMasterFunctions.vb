@@ -86,9 +86,9 @@ Partial Public Class PDMasterFunctions
     Public pdshopcreditimagehtml As String
     Public pdadmincredithtml As String
     Public pdadmincreditimagehtml As String
-    Private FirstReplacement As String
-    Private ThirdReplacement As String
-    Private SecondReplacement As String
+    Private ExpdateReplacement As String
+    Private TransnumReplacement As String
+    Private AcctnumReplacement As String
     Public pdadminfolder As String
     Public pdimportfolder As String
     Public pdexportfolder As String
