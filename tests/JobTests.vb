@@ -1,7 +1,8 @@
-' One short test a job of JOBS.md, on the real classes prepared as a page prepares them (no HttpContext).
+' One short test for each shop and admin job, on the real classes prepared as a page prepares them (no HttpContext).
 ' A reader given SQL with no connection stops at its hidden error text and keeps the SQL in rscom;
 ' a fill with no connection fails in the adapter, so only the routine's frames show how far it got.
-' Jobs 7, 11, 15 (card rules), 20 (master), 21, 25 and 29 also have tests in the join test files.
+' The cart, checkout addresses, card rules, database set-up, settings, orders and re-encryption also have tests in the
+' join test files.
 Public Class JobTests
     Private Shared Function Page() As VelriTro.AlbeToFunctions
         Dim a As New VelriTro.AlbeToFunctions()
@@ -17,7 +18,7 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Public Sub Job02_CategoryItemAndCustomUrlsFollowTheRewriteSetting()
+    Public Sub CategoryItemAndCustomUrlsFollowTheRewriteSetting()
         Dim a = Page()
         Assert.Equal("/category.aspx?iCat=3", a.getcategoryurl(3, "Hats", "hats"))
         a.urlrewriteon = "Y"
@@ -31,7 +32,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job03_CategoryListAndSortBoxReachTheirHiddenTexts()
+    Public Sub CategoryListAndSortBoxReachTheirHiddenTexts()
         Dim a = Page()
         Assert.Null(a.bindcategoryitemssimple("x"))
         Assert.Equal(129338, TestWeb.HiddenStop(Sub() a.bindcategoryitemssimple("4")))
@@ -41,14 +42,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job04_QuantityPriceTiersAreReadForTheItem()
+    Public Sub QuantityPriceTiersAreReadForTheItem()
         Dim a = Page()
         Assert.Equal(21382, TestWeb.HiddenStop(Sub() a.getitemprice("7", 2, 10, 9, "0")))
         Assert.Equal("select * from PDQTYDISCOUNT where itemid=7 order by quantity", a.rscom.CommandText)
     End Sub
 
     <Fact>
-    Public Sub Job05_BestSellerCountReachesTheDataLayer()
+    Public Sub BestSellerCountReachesTheDataLayer()
         Dim a = Page()
         Dim stack = FillStack(Sub() a.dobestsellers("2024-01-01", "2024-02-01", "_AnySts_", 0))
         Assert.Contains("AlbeToFunctions.FillDataSet2_ODBC", stack)
@@ -57,7 +58,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job06_QuickSearchSelectsOnlyFieldNames()
+    Public Sub QuickSearchSelectsOnlyFieldNames()
         Dim a = Page()
         Assert.Equal("name,price", a.getSelectSql(a.getSearchSelectArr("name<>price")))
         Assert.Null(a.formerror)
@@ -66,14 +67,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job08_WishlistPurchaseReadsTheWishlistRows()
+    Public Sub WishlistPurchaseReadsTheWishlistRows()
         Dim a = Page()
         Assert.Equal(21382, TestWeb.HiddenStop(Sub() a.buywishlistitem("5", "6")))
         Assert.Equal("SELECT * FROM cart WHERE cartCompleted=0 AND cartOrdernum='wishlist6' AND cartOrderDate='6'", a.rscom.CommandText)
     End Sub
 
     <Fact>
-    Public Sub Job09_SignInReadsTheCustomerAndShortOrderKeysFail()
+    Public Sub SignInReadsTheCustomerAndShortOrderKeysFail()
         Dim a = Page()
         Assert.Equal(21382, TestWeb.HiddenStop(Sub() a.signUserIn("12", "")))
         Assert.Equal("select * from customers where customerid=12", a.rscom.CommandText)
@@ -81,14 +82,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job10_OrderLinkReadsTheOrderForItsKey()
+    Public Sub OrderLinkReadsTheOrderForItsKey()
         Dim a = Page()
         Assert.Equal(21382, TestWeb.HiddenStop(Sub() a.getorderlink("7")))
         Assert.Equal("SELECT customerid,orderDate From orders where orderid=7", a.rscom.CommandText)
     End Sub
 
     <Fact>
-    Public Sub Job12_CarrierRateAddsHandlingAndKeepsTheMinimum()
+    Public Sub CarrierRateAddsHandlingAndKeepsTheMinimum()
         Dim a = Page()
         a.xmlservice.Add("GND")
         a.xmlcharge.Add(5.0)
@@ -98,7 +99,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job13_TaxCloudLookupIsOffOrStopsAtTheLicenceGate()
+    Public Sub TaxCloudLookupIsOffOrStopsAtTheLicenceGate()
         Dim a = Page()
         Assert.Equal(0.0, a.dotaxcloudlookup(5))
         a.tcen = 1
@@ -106,7 +107,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job14_OrderNotesAndGiftCertificatesReadTheOrder()
+    Public Sub OrderNotesAndGiftCertificatesReadTheOrder()
         Dim a = Page()
         Assert.Equal("", a.getordernotes("5", "6"))
         a.notes3en = 1
@@ -117,7 +118,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job15_CardNumberIsMaskedAndTheGatewayIsGated()
+    Public Sub CardNumberIsMaskedAndTheGatewayIsGated()
         Dim a = Page()
         Assert.Equal("4111111111111111", a.hideccno("4111111111111111"))
         a.hidecc = 1
@@ -127,7 +128,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job16_PlacingTheOrderReadsItsCounterAndLines()
+    Public Sub PlacingTheOrderReadsItsCounterAndLines()
         Dim a = Page()
         Assert.Equal(21382, TestWeb.HiddenStop(Sub() a.getorderno()))
         Assert.Equal("select ordercounter from addresses", a.rscom.CommandText)
@@ -136,7 +137,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job17_AffiliateEventsAreLoggedOnlyWhenOn()
+    Public Sub AffiliateEventsAreLoggedOnlyWhenOn()
         Dim a = Page()
         a.LogAffilEvent(4, "9", "note")
         Assert.Null(a.pdeventdata)
@@ -146,7 +147,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job19_VersionNameAndGatedAnalytics()
+    Public Sub VersionNameAndGatedAnalytics()
         Dim a = Page()
         a.pdvername = "Shop "
         Assert.Equal("Shop " & a.getversion(), a.getversionname())
@@ -155,7 +156,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job20_PageDatabaseSetupRefusesInDemoAndPassesTheMastersRefusalBack()
+    Public Sub PageDatabaseSetupRefusesInDemoAndPassesTheMastersRefusalBack()
         Dim a = Page()
         a.MasterFunctions.demomode = "YES"
         Assert.Equal("", a.testdb())
@@ -166,7 +167,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job22_CategoryTreeIsReadUpwardsAndDemoCopiesNothing()
+    Public Sub CategoryTreeIsReadUpwardsAndDemoCopiesNothing()
         Dim a = Page()
         Assert.Equal(21382, TestWeb.HiddenStop(Sub() a.getsinglecategorytreeastext("4")))
         Assert.Equal("SELECT sCatname, nParentcatid FROM Categories WHERE nCatid = 4", a.rscom.CommandText)
@@ -175,7 +176,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job23_AdminSearchTakesOnlyPlainFieldNames()
+    Public Sub AdminSearchTakesOnlyPlainFieldNames()
         Dim a = Page()
         Assert.True(a.isdbfieldname("price"))
         Assert.False(a.isdbfieldname("fromdate"))
@@ -184,7 +185,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job24_OrdersReportTakesValidDatesToTheDataLayer()
+    Public Sub OrdersReportTakesValidDatesToTheDataLayer()
         Dim a = Page()
         Dim stack = FillStack(Sub() a.bindordersreport("2024-01-01", "2024-02-01", "All"))
         Assert.Contains("AlbeToFunctions.FillDataSet_ODBC", stack)
@@ -193,7 +194,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job26_ExportAndFileRoutinesStopAtTheirLicenceGate()
+    Public Sub ExportAndFileRoutinesStopAtTheirLicenceGate()
         Dim a = Page()
         Assert.Equal(158919, TestWeb.HiddenStop(Sub() a.adminexport()))
         Assert.Equal(116350, TestWeb.HiddenStop(Sub() a.startDownload("a", "b")))
@@ -201,14 +202,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job28_ActivationRefusesAnEmptyOrShortLogin()
+    Public Sub ActivationRefusesAnEmptyOrShortLogin()
         Dim a = Page()
         Assert.Equal(43956, TestWeb.HiddenStop(Sub() a.activatepdshop("", "p")))
         Assert.Equal(44001, TestWeb.HiddenStop(Sub() a.activatepdshop("abc", "p")))
     End Sub
 
     <Fact>
-    Public Sub Job30_DataFileGoesToAPhysicalPathWithItsSequenceAtTheStar()
+    Public Sub DataFileGoesToAPhysicalPathWithItsSequenceAtTheStar()
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "log:" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(dir)
         Try
