@@ -36,10 +36,9 @@ Partial Public Class AlbeToFunctions
         If semailcc <> "" Then myMessage.CC.Add(semailcc)
         myMessage.Subject = semailsubject
         If semailreplyto <> "" Then myMessage.ReplyTo = New System.Net.Mail.MailAddress(semailreplyto, semailreplytoname)
-        Dim areplace As AlbeToFunctions = Me
         ' This site-wide setting forces an HTML body with fixed encodings and ignores
         ' semailformat.
-        If areplace.getWebConfigSetting(StringTable.GetString(116404)) = StringTable.GetString(486) Then
+        If getWebConfigSetting(StringTable.GetString(116404)) = StringTable.GetString(486) Then
             semailbody = Replace(semailbody, StringTable.GetString(6131), StringTable.GetString(20878))
             myMessage.Body = semailbody
             myMessage.IsBodyHtml = True

@@ -136,8 +136,7 @@ Partial Public Class AlbeToFunctions
 
         ' The setup value is read again so setupxml holds the state saved after blanking. If the
         ' query returns no row, setupxml keeps its previous value.
-        Dim sql As Object = StringTable.GetString(71701)
-        OpenDataReader(CStr(sql))
+        OpenDataReader(StringTable.GetString(71701))
         If ReadDataItem.Read() Then
             setupxml = ReadData("data.xml")
         End If
