@@ -128,6 +128,7 @@ Sub LoadPDadminDefault(fpagelevel As Integer)
 			Catch ex As Exception
 				dbtest = 0
 				System.Web.HttpContext.Current.Server.ClearError()
+				verifyadminloggedin(0)
 			End Try
 		End If
 
