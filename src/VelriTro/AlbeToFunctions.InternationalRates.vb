@@ -190,9 +190,9 @@ Partial Public Class AlbeToFunctions
             For Each elem In nodeList
                 Dim passcharge As String = elem.SelectSingleNode(StringTable.GetString(161402)).InnerText
                 ' The last two characters are split from the rest with a separator between them,
-                ' e.g. "1234" becomes "12", separator, "34". A charge shorter than two characters
-                ' makes Left throw.
-                Dim charge As Double = CDbl(Left(passcharge, Len(passcharge) - 2) + StringTable.GetString(9823) + Right(passcharge, 2))
+                ' e.g. "1234" becomes "12", separator, "34"; a one-character charge such as "0"
+                ' keeps nothing before the separator.
+                Dim charge As Double = CDbl(Left(passcharge, Math.Max(Len(passcharge) - 2, 0)) + StringTable.GetString(9823) + Right(passcharge, 2))
 
                 ' Every list gets an entry only when the charge is above zero, so they stay
                 ' parallel. CInt throws on non-numeric text.
