@@ -265,7 +265,7 @@ Partial Public Class AlbeToFunctions
         Return csb.ConnectionString
     End Function
     Function fixDelim(ByVal itext) As String
-        If itext = "" Or IsDBNull(itext) Then
+        If IsDBNull(itext) OrElse itext = "" Then
             Return ("")
         Else
             If Len(itext) > 0 Or itext <> "" Then
