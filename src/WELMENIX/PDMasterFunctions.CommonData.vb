@@ -120,8 +120,8 @@ Partial Public Class PDMasterFunctions
                 posstart = InStr(sdata, starttagsearch) + Len(starttagsearch)
                 sdata = Right(sdata, Len(sdata) - (posstart - 1))
                 posend = InStr(sdata, endtagsearch)
-                ' If no end tag follows the start tag, posend is 0 and Left gets -1, which throws.
-                getatag = Left(sdata, posend - 1)
+                ' If no end tag follows the start tag, posend is 0 and the result is empty.
+                getatag = Left(sdata, Math.Max(posend - 1, 0))
             End If
 
         End If
