@@ -17,9 +17,8 @@ Partial Public Class AlbeToFunctions
         If pderror = StringTable.GetString(1408) Then
         ElseIf MasterFunctions.isFeatureReady(StringTable.GetString(116350)) = False Then
             formaterror = StringTable.GetString(116355) & MasterFunctions.notreadymessage
-            ' An empty return is the same as a successful send; the not-ready reason is only in
-            ' formaterror.
-            Sendemail_withreplyto = ""
+            ' The not-ready reason is returned, since an empty return means a successful send.
+            Sendemail_withreplyto = formaterror
             Exit Function
         End If
         Dim myMessage As System.Net.Mail.MailMessage

@@ -168,7 +168,7 @@ Partial Public Class AlbeToFunctions
         Else
             If MasterFunctions.isFeatureReady("Class:AlbeToFunctions|Function:Sendemail|" + "d26f5929-d37c-4eaa-af48-34f09fd2eb29") = False Then
                 formaterror = "<b>There was a problem with your shopping cart software.  Your account is not setup properly for email.  Please contact your webmaster.</b><br><br>" + MasterFunctions.notreadymessage
-                Return ""
+                Return formaterror
             End If
         End If
         Dim OLmsg As New System.Net.Mail.MailMessage()
