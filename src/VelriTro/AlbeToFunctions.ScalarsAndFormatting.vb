@@ -223,10 +223,10 @@ Public Function savedate(ByVal strin As String) As String
         End If
         Dim intpartlen, useamt, numlen As Integer
         numin = FormatNumber(checkNullN(numin) * currrate, 2, , , TriState.False)
-        intpartlen = Len(Int(numin) & "")
+        intpartlen = Len(Fix(numin) & "")
         numlen = Len(numin & "")
         ' CInt raises an overflow if the integer part is outside the Integer range.
-        Dim numintd As Integer = CInt(Int(numin) & "")
+        Dim numintd As Integer = CInt(Fix(numin) & "")
         Dim numtoout As String = ""
         ' Walks the integer digits right to left, putting cursep1 before every third digit. 1234
         ' gives "4", "34", "234", ",234", "1,234". The last pass takes Left(numintd, 0) and adds
@@ -264,9 +264,9 @@ Public Function savedate(ByVal strin As String) As String
         End If
         Dim intpartlen, useamt, numlen As Integer
         numin = FormatNumber(checkNullN(numin), 2, , , TriState.False)
-        intpartlen = Len(Int(numin) & "")
+        intpartlen = Len(Fix(numin) & "")
         numlen = Len(numin & "")
-        Dim numintd As Integer = CInt(Int(numin) & "")
+        Dim numintd As Integer = CInt(Fix(numin) & "")
         Dim numtoout As String = ""
         For useamt = 0 To intpartlen
             numtoout = Right(Left(numintd, intpartlen - useamt), 1) & numtoout
@@ -291,9 +291,9 @@ Public Function savedate(ByVal strin As String) As String
             Exit Function
         End If
         Dim intpartlen, useamt, numlen As Integer
-        intpartlen = Len(Int(numin) & "")
+        intpartlen = Len(Fix(numin) & "")
         numlen = Len(numin & "")
-        Dim numintd As Integer = CInt(Int(numin) & "")
+        Dim numintd As Integer = CInt(Fix(numin) & "")
         Dim numtoout As String = ""
         For useamt = 0 To intpartlen
             numtoout = Right(Left(numintd, intpartlen - useamt), 1) & numtoout
@@ -319,7 +319,7 @@ Public Function savedate(ByVal strin As String) As String
             shownum = numin
             Exit Function
         End If
-        Dim intpartlen As Integer = Len(Int(numin) & "")
+        Dim intpartlen As Integer = Len(Fix(numin) & "")
         Dim numlen As Integer = Len(numin & "")
         If numlen > intpartlen Then
             ' Swaps the decimal character for numdec1. "12.5" has an integer part of length 2, so
@@ -335,7 +335,7 @@ Public Function savedate(ByVal strin As String) As String
             shownumD = FormatNumber(checkNullN(numin), 2)
             Exit Function
         End If
-        Dim intpartlen As Integer = Len(Int(numin) & "")
+        Dim intpartlen As Integer = Len(Fix(numin) & "")
         Dim numlen As Integer = Len(numin & "")
         If numlen > intpartlen Then
             shownumD = Left(numin, intpartlen) & numdec1 & Right(numin, numlen - intpartlen - 1)

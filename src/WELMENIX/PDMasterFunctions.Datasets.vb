@@ -134,7 +134,7 @@ Partial Public Class PDMasterFunctions
         End If
         Dim count1 As Integer
         Dim count2 As Integer
-        count1 = Len(Int(numin) & "")
+        count1 = Len(Fix(numin) & "")
         count2 = Len(numin & "")
         If count2 > count1 Then
             shownum = Left(numin, count1) & numdec1 & Right(numin, count2 - count1 - 1)
