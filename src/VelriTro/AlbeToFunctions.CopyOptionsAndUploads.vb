@@ -207,7 +207,7 @@ Partial Public Class AlbeToFunctions
             rowcommission = 0
             ordersubtotal = checkNullN(ds.Tables(0).Rows(im)("subtotal"))
             ordershipping = checkNullN(ds.Tables(0).Rows(im)("shippingcost"))
-            orderdeductions = ordersubtotal + Math.Round((ordertotal * (ordershipping * 0.01)), 2)
+            orderdeductions = ordershipping
             tempcommamount = ordertotal - orderdeductions
             rowcommission = Math.Round((tempcommamount * (temppercent * 0.01)), 2)
             ds.Tables(0).Rows(im)("totalearnings") = showcurr(rowcommission)
