@@ -87,7 +87,7 @@ Partial Public Class AlbeToFunctions
         Dim dRN1 As Double
         Dim dRN2 As Double
         Dim dRN3 As Double
-        Dim randy As New Random
+        Dim randy As New Random(Guid.NewGuid().GetHashCode())
         ' Next(50000000) gives 0 to 49,999,999, up to 8 digits with no leading zeros, so the
         ' length of each part varies.
         dRN1 = randy.Next(50000000)

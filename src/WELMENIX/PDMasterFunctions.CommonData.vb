@@ -3,8 +3,8 @@ Partial Public Class PDMasterFunctions
     Inherits System.Web.UI.Page
 
     Public Function getrandseq() As String
-        ' This is seeded from the clock, so calls made close together can return the same numbers.
-        Dim r1 As New Random
+        ' Each call seeds from a new GUID, so calls made close together get different numbers.
+        Dim r1 As New Random(Guid.NewGuid().GetHashCode())
         Dim val1 As Double
         Dim val2 As Double
         Dim val3 As Double
