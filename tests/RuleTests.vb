@@ -28,6 +28,13 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub MissingTextGivesAnEmptyValue()
+        Assert.Equal("", albe.fixDelim(DBNull.Value))
+        Assert.Equal("xy", master.getatag("a", "<a>xy</a>"))
+        Assert.Equal("", master.getatag("a", "<a>xy"))
+    End Sub
+
+    <Fact>
     Public Sub FolderSettingGetsATrailingSlash()
         Assert.Equal("store/", albe.fixfolderpaths("store", "/shop/"))
         Assert.Equal("", albe.fixfolderpaths("/", "/shop/"))

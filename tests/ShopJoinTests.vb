@@ -32,6 +32,8 @@ Public Class ShopJoinTests
             a.cursep1 = "." : a.curdec1 = "," : a.curdec2 = "."
             Assert.Equal("1234.56", a.SaveNum("1.234,56"))
             Assert.Equal("1234.56", a.savecurr("1.234,56"))
+            a.currrate = 1
+            Assert.Equal("-12,50", a.showcurr("-12.5"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = before
         End Try
