@@ -180,7 +180,7 @@ Partial Public Class AlbeToFunctions
         ds.Tables(0).Columns.Add(dc)
         Dim im As Integer
         Dim totalsold, totalearnings, rowcommission, tempcommamount, temppercent As Double
-        Dim ordertotal, ordersubtotal, ordershipping, orderdeductions As Double
+        Dim ordertotal, ordershipping, orderdeductions As Double
         Dim tpc As Integer = ds.Tables(0).Rows.Count
         totalsold = 0
         totalearnings = 0
@@ -205,7 +205,6 @@ Partial Public Class AlbeToFunctions
             tempcommamount = 0
             orderdeductions = 0
             rowcommission = 0
-            ordersubtotal = checkNullN(ds.Tables(0).Rows(im)("subtotal"))
             ordershipping = checkNullN(ds.Tables(0).Rows(im)("shippingcost"))
             orderdeductions = ordershipping
             tempcommamount = ordertotal - orderdeductions
