@@ -285,7 +285,7 @@ totcnt = Me.checkNull(ds1.Tables(0).Rows(i)("pdid"))
 For j = 0 To ocnt - 1
 ftmp = Me.checkNull(ds1.Tables(1).Rows(j)("pdprodid"))
 If ftmp = Me.checkNull(ds1.Tables(0).Rows(i)("pdid")) Then
-totamount = totamount + Me.checkNullN(ds1.Tables(1).Rows(j)("sold"))
+totamount = totamount + Me.checkNullN(ds1.Tables(1).Rows(j)("pdorder"))
 End If
 Next
 
