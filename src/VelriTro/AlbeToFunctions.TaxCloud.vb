@@ -42,6 +42,7 @@ Partial Public Class AlbeToFunctions
         	Dim sorigzip as string = readdata("origzip")
         	Dim sorig4zip as string = readdata("origfourzip")
         	Dim sorigaddress as string = readdata("origaddress")
+        	Dim sdefaulttic as string = readdata("LoginID")
         CloseData()
 
         ' The shared fields read below (cart, customer, ship country, carrier rate, order number
@@ -80,9 +81,9 @@ Partial Public Class AlbeToFunctions
                 cloudstring.Append("	{")
                 cloudstring.Append("		""index"": """ & i & """,")
                 cloudstring.Append("		""itemID"": """ & xmlitemno.Item(i) & """,")
-                ' An item with no tax code sends the origin state value as its TIC.
+                ' An item with no tax code sends the default TIC, as the tax lookup does.
                 if (checkNull(xmltaxcode.Item(i))) = "" Then
-                    cloudstring.Append("		""TIC"": """ & sorigstate & """,")
+                    cloudstring.Append("		""TIC"": """ & sdefaulttic & """,")
                 else
                     cloudstring.Append("		""TIC"": """ & xmltaxcode.Item(i) & """,")
                 end if
@@ -178,6 +179,7 @@ Partial Public Class AlbeToFunctions
         	Dim sorigzip as string = readdata("origzip")
         	Dim sorig4zip as string = readdata("origfourzip")
         	Dim sorigaddress as string = readdata("origaddress")
+        	Dim sdefaulttic as string = readdata("LoginID")
         CloseData()
         Dim b As Boolean = getOrderVariables("", forderid, "")
         Dim order As DataView = bindorderdetail("", forderid)
@@ -201,7 +203,7 @@ Partial Public Class AlbeToFunctions
                 cloudstring.Append("		""index"": """ & i & """,")
                 cloudstring.Append("		""itemID"": """ & xmlitemno.Item(i) & """,")
                 if (checkNull(xmltaxcode.Item(i))) = "" Then
-                    cloudstring.Append("		""TIC"": """ & sorigstate & """,")
+                    cloudstring.Append("		""TIC"": """ & sdefaulttic & """,")
                 else
                     cloudstring.Append("		""TIC"": """ & xmltaxcode.Item(i) & """,")
                 end if
