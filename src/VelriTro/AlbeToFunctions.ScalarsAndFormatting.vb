@@ -223,6 +223,9 @@ Public Function savedate(ByVal strin As String) As String
         End If
         Dim intpartlen, useamt, numlen As Integer
         numin = FormatNumber(checkNullN(numin) * currrate, 2, , , TriState.False)
+        ' A minus sign is taken off first, so it is not grouped as a digit and "-0.5" keeps it.
+        Dim numsign As String = ""
+        If Left(numin, 1) = "-" Then numsign = "-" : numin = Mid(numin, 2)
         intpartlen = Len(Fix(numin) & "")
         numlen = Len(numin & "")
         ' CInt raises an overflow if the integer part is outside the Integer range.
@@ -251,7 +254,7 @@ Public Function savedate(ByVal strin As String) As String
         End If
         ' If only one digit follows the separator, a "0" is added so there are always two.
         If Left(Right(cfin, 2), 1) = curdec1 Then cfin &= "0"
-        showcurr = cursym1 & cfin & cursym2
+        showcurr = cursym1 & numsign & cfin & cursym2
     End Function
 
     ''' <summary>
@@ -264,6 +267,9 @@ Public Function savedate(ByVal strin As String) As String
         End If
         Dim intpartlen, useamt, numlen As Integer
         numin = FormatNumber(checkNullN(numin), 2, , , TriState.False)
+        ' A minus sign is taken off first, so it is not grouped as a digit and "-0.5" keeps it.
+        Dim numsign As String = ""
+        If Left(numin, 1) = "-" Then numsign = "-" : numin = Mid(numin, 2)
         intpartlen = Len(Fix(numin) & "")
         numlen = Len(numin & "")
         Dim numintd As Integer = CInt(Fix(numin) & "")
@@ -283,7 +289,7 @@ Public Function savedate(ByVal strin As String) As String
             cfin = numtoout & primarycurdec1 & "00"
         End If
         If Left(Right(cfin, 2), 1) = primarycurdec1 Then cfin &= "0"
-        showPrimarycurr = primarycursym1 & cfin & primarycursym2
+        showPrimarycurr = primarycursym1 & numsign & cfin & primarycursym2
     End Function
     Public Function showNumC(ByVal numin As String) As String
         If SkipNumberFormat <> "1" Then
@@ -291,6 +297,9 @@ Public Function savedate(ByVal strin As String) As String
             Exit Function
         End If
         Dim intpartlen, useamt, numlen As Integer
+        ' A minus sign is taken off first, so it is not grouped as a digit and "-0.5" keeps it.
+        Dim numsign As String = ""
+        If Left(numin, 1) = "-" Then numsign = "-" : numin = Mid(numin, 2)
         intpartlen = Len(Fix(numin) & "")
         numlen = Len(numin & "")
         Dim numintd As Integer = CInt(Fix(numin) & "")
@@ -310,8 +319,8 @@ Public Function savedate(ByVal strin As String) As String
             cfin = numtoout & curdec1 & "00"
         End If
         If Left(Right(cfin, 2), 1) = curdec1 Then cfin &= "0"
-        ' Any minus sign is removed, so negative input is shown without its sign.
-        cfin = Replace(cfin, "-", "")
+        ' The sign taken off above goes back in front of the grouped digits.
+        cfin = numsign & cfin
         showNumC = cfin
     End Function
     Public Function shownum(ByVal numin As String) As String
@@ -319,14 +328,17 @@ Public Function savedate(ByVal strin As String) As String
             shownum = numin
             Exit Function
         End If
+        ' A minus sign is taken off first, so "-0.5" keeps it.
+        Dim numsign As String = ""
+        If Left(numin, 1) = "-" Then numsign = "-" : numin = Mid(numin, 2)
         Dim intpartlen As Integer = Len(Fix(numin) & "")
         Dim numlen As Integer = Len(numin & "")
         If numlen > intpartlen Then
             ' Swaps the decimal character for numdec1. "12.5" has an integer part of length 2, so
             ' the result is "12", numdec1, "5".
-            shownum = Left(numin, intpartlen) & numdec1 & Right(numin, numlen - intpartlen - 1)
+            shownum = numsign & Left(numin, intpartlen) & numdec1 & Right(numin, numlen - intpartlen - 1)
         Else
-            shownum = "" & numin
+            shownum = numsign & numin
         End If
     End Function
 
@@ -335,13 +347,16 @@ Public Function savedate(ByVal strin As String) As String
             shownumD = FormatNumber(checkNullN(numin), 2)
             Exit Function
         End If
+        ' A minus sign is taken off first, so "-0.5" keeps it.
+        Dim numsign As String = ""
+        If Left(numin, 1) = "-" Then numsign = "-" : numin = Mid(numin, 2)
         Dim intpartlen As Integer = Len(Fix(numin) & "")
         Dim numlen As Integer = Len(numin & "")
         If numlen > intpartlen Then
-            shownumD = Left(numin, intpartlen) & numdec1 & Right(numin, numlen - intpartlen - 1)
+            shownumD = numsign & Left(numin, intpartlen) & numdec1 & Right(numin, numlen - intpartlen - 1)
         Else
             ' A whole number gets numdec1 and "00", so "7" becomes "7", numdec1, "00".
-            shownumD = "" & numin & numdec1 & "00"
+            shownumD = numsign & numin & numdec1 & "00"
         End If
         If Left(Right(shownumD, 2), 1) = numdec1 Then shownumD &= "0"
     End Function

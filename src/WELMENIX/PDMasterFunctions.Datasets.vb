@@ -134,12 +134,15 @@ Partial Public Class PDMasterFunctions
         End If
         Dim count1 As Integer
         Dim count2 As Integer
+        ' A minus sign is taken off first, so "-0.5" keeps it.
+        Dim countsign As String = ""
+        If Left(numin, 1) = "-" Then countsign = "-" : numin = Mid(numin, 2)
         count1 = Len(Fix(numin) & "")
         count2 = Len(numin & "")
         If count2 > count1 Then
-            shownum = Left(numin, count1) & numdec1 & Right(numin, count2 - count1 - 1)
+            shownum = countsign & Left(numin, count1) & numdec1 & Right(numin, count2 - count1 - 1)
         Else
-            shownum = "" & numin
+            shownum = countsign & numin
         End If
     End Function
     Sub FillDataSet(ByVal ds As DataSet, ByVal sSql As String, ByVal dtname As String)

@@ -27,6 +27,9 @@ Partial Public Class PDMasterFunctions
             Else
                 Dim carry1 As String
                 Dim carry5 As String
+                ' A minus sign is taken off first, so it is not grouped as a digit and "-0.5" keeps it.
+                Dim carrysign As String = ""
+                If Left(numin, 1) = "-" Then carrysign = "-" : numin = Mid(numin, 2)
                 ' n counts the integer digits and n2 the whole text. The fraction is taken as
                 ' everything after a one-character separator.
                 n = Len(Fix(numin) & "")
@@ -49,8 +52,8 @@ Partial Public Class PDMasterFunctions
                     carry5 = carry1 & curdec1 & "00"
                 End If
                 If Left(Right(carry5, 2), 1) = curdec1 Then carry5 = carry5 & "0"
-                ' Every "-" is removed, so the output carries no sign.
-                carry5 = Replace(carry5, "-", "", 1, , vbBinaryCompare)
+                ' The sign taken off above goes back in front of the grouped digits.
+                carry5 = carrysign & carry5
                 showNumC = carry5
             End If
     End Function
