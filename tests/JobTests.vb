@@ -55,6 +55,22 @@ Public Class JobTests
         Assert.Contains("AlbeToFunctions.FillDataSet2_ODBC", stack)
         Assert.Contains("AlbeToFunctions.dobestsellers", stack)
         Assert.Equal(21771, TestWeb.HiddenStop(Sub() a.getfeatureditems("ritemocperpage")))
+        ' On the site's database (test.sh starts it), in temporary tables of this connection: each product gets the
+        ' quantities of its order lines.
+        Dim config As New System.Xml.XmlDocument()
+        config.Load(IO.Path.Combine(AppContext.BaseDirectory, "../../../../web/web.config"))
+        a.MasterFunctions.dbstring = config.SelectSingleNode("//add[@key='dbstring']/@value").Value
+        a.MasterFunctions.opendb_ODBC()
+        For Each statement In {"create temporary table pdgeneral (pdid int, numsold decimal(9,2), orderdate date)",
+                         "create temporary table orders (orderid int, processdate date, orderstatus varchar(9))",
+                         "create temporary table pdorders (orderid int, pdprodid int, pdprice decimal(9,2), pdorder int)",
+                         "insert into pdgeneral values (1, 0, '2024-01-05')", "insert into orders values (10, '2024-01-10', 'x')",
+                         "insert into pdorders values (10, 1, 9.5, 3), (10, 1, 9.5, 2)"}
+            a.sqlexecute(statement)
+        Next
+        Assert.Equal(1, a.dobestsellers("2024-01-01", "2024-02-01", "_AnySts_", 0))
+        Assert.Equal(5D, CDec(New System.Data.Odbc.OdbcCommand("select numsold from pdgeneral", a.MasterFunctions.dbconn).ExecuteScalar()))
+        a.MasterFunctions.dbconn.Close()
     End Sub
 
     <Fact>

@@ -92,7 +92,7 @@ Public Class MasterJoinTests
         master.cursep1 = ","
         master.curdec1 = "."
         Assert.Equal("1,234,567.00", master.showNumC("1234567"))
-        Assert.Equal("1,234.50", master.showNumC("-1234.5"))
+        Assert.Equal("-1,234.50", master.showNumC("-1234.5"))
     End Sub
 
     <Fact>

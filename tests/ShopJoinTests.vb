@@ -34,6 +34,9 @@ Public Class ShopJoinTests
             Assert.Equal("1234.56", a.savecurr("1.234,56"))
             a.currrate = 1
             Assert.Equal("-12,50", a.showcurr("-12.5"))
+            Assert.Equal("-0,50", a.showcurr("-0.5"))
+            Assert.Equal("-1.234,50", a.showNumC("-1234.5"))
+            Assert.Equal("-0,5", a.shownum("-0.5"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = before
         End Try
